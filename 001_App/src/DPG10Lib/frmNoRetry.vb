@@ -1,0 +1,22 @@
+Namespace DPG10Lib
+Public Class frmNoRetry
+
+    ''' <summary>
+    ''' Friend, so only code in this assembly can subscribe.
+    ''' </summary>
+    Friend Event Abbrechen()
+
+    Private Sub frmNoRetry_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Text = Uebersetze("Kontakt unterbrochen")
+        btnAbbrechen.Text = Uebersetze("Abbrechen")
+    End Sub
+
+    Private Sub btnAbbrechen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAbbrechen.Click
+        ' Disabled first so repeated clicks cannot raise Abbrechen more than once.
+        btnAbbrechen.Enabled = False
+        Me.Text = Uebersetze("")
+        RaiseEvent Abbrechen()
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace App
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+    Friend Module SettingsAccess
+
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.My.MySettings
+            Get
+                ' Always returns the single shared instance, never a new settings object.
+                Return Global.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -329,7 +329,7 @@ Public Class Root
 
                 ' Without a connection, pValue(1) keeps whatever the caller put there.
                 If AppGlobals.Connection IsNot Nothing Then
-                    pValue(1) = CDate(AppGlobals.Connection)
+                    pValue(1) = AppGlobals.Connection
                 End If
 
             Case 13
@@ -354,7 +354,7 @@ Public Class Root
                 lResult = True
                 ' When the mode is not off, the device is not touched and the result is False.
                 If SystemHelpers.IsModeOff() Then
-                    TransferHelper.Connect()
+                    TransferHelper.AcquireHandle()
                     NativeDialog.GetDeviceState(TransferHelper.GetNativeHandle(), lBytein)
 
                     ' Busy= Bit2 und 3 gesetzt
@@ -424,7 +424,7 @@ Public Class Root
                 Counter = Name.IndexOf(CStr("Version="))
                 Counter = Counter + Len(CStr("Version="))
 
-                Do While Char.IsDigit(Name.Chars(Counter)) Or Name.Chars(Counter) = "_"
+                Do While Char.IsDigit(Name.Chars(Counter)) Or Name.Chars(Counter) = "."
 
                     temptext = temptext + Name.Chars(Counter)
                     Counter = Counter + 1

@@ -59,5 +59,9 @@ Namespace DPG10Lib
 
         End Sub
 
+        Private Function ParseSingle(ByVal text As String, ByRef value As Single) As Boolean
+            Return Single.TryParse(text, value)
+        End Function
+
     End Class
 End Namespace

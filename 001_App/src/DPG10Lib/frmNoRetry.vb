@@ -18,5 +18,9 @@ Public Class frmNoRetry
         RaiseEvent Abbrechen()
     End Sub
 
+    Private Function Uebersetze(ByVal text As String) As String
+        Return App.Shared.RuntimeSettings.GetText(text)
+    End Function
+
 End Class
 End Namespace

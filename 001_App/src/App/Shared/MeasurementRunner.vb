@@ -320,13 +320,13 @@ Partial Module MeasurementRunner
                 SetTestCurrentLow(True) AndAlso _
                 AdjustUd(True) AndAlso _
                 SetMeasurementType(ResourceStrings.ReadResourceString(471)) Then
-            RuntimeSettings.ApiRoot.sngWid = MeasureWidth()
+            RuntimeSettings.ApiRoot.WidthFactor = MeasureWidth()
             ' A width equal to widthMax is accepted. The codes 9998 and 9999 from MeasureWidth
-            ' exceed every widthMax SetWidthLimits sets (at most 3000), so they fail here. sngWid
+            ' exceed every widthMax SetWidthLimits sets (at most 3000), so they fail here. WidthFactor
             ' keeps the value even when it is rejected.
-            If Not (RuntimeSettings.ApiRoot.sngWid > widthMax) Then
+            If Not (RuntimeSettings.ApiRoot.WidthFactor > widthMax) Then
                 result = True
-                width = RuntimeSettings.ApiRoot.sngWid
+                width = RuntimeSettings.ApiRoot.WidthFactor
             End If
         End If
 
@@ -593,7 +593,7 @@ Partial Module MeasurementRunner
 #End Region
 
 #Region " W: direct output without filtering "
-            measurement.Resistance = RuntimeSettings.ApiRoot.sngWid
+            measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
             ' Must stay after the Iw block, since it reads I_inc_Values filled there.
             Dim pulseAccepted As Boolean = PulseDurationUpdater.Run(RuntimeSettings.ApiRoot, 6, measurement.UsedPulseDuration, Holder023.Run(measurement.I_inc_Values, Holder119.Run(measurement.I_inc_Values)))
 
@@ -766,7 +766,7 @@ Partial Module MeasurementRunner
 #End Region
 
 #Region " W: direct output without filtering "
-            measurement.Resistance = RuntimeSettings.ApiRoot.sngWid
+            measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
             ' Must follow the I_a loop, since it reads I3Ph_a_Values.
             PulseDurationUpdater.Run(RuntimeSettings.ApiRoot, 6, measurement.UsedPulseDuration, Holder023.Run(measurement.I3Ph_a_Values, Holder119.Run(measurement.I3Ph_a_Values)))
 

@@ -228,6 +228,18 @@ Friend Sub SendByte(bytCommand As Byte, Optional frm As Form = Nothing)
     LibSendCommand(GetPort(), Chr(bytCommand))
 End Sub
 
+''' <summary>
+''' Opens and configures the port for one exchange, as TransferHelper.AcquireHandle does for USB;
+''' EndSerialWait closes it again.
+''' </summary>
+Friend Sub BeginSerialWait(ByVal waitText As String)
+    RuntimeSettings.Initialize()
+End Sub
+
+Friend Sub EndSerialWait(ByVal waitText As String)
+    GetPort().Close()
+End Sub
+
 #End Region
 
 

@@ -13,6 +13,14 @@ Namespace App.[Shared]
 			Return m_hSend
 		End Function
 
+		''' <summary>
+		''' Opens the USB connection into the shared handle that ReleaseHandle closes. True when the
+		''' driver reports success.
+		''' </summary>
+		Friend Function AcquireHandle() As Boolean
+			Return NativeDialog.FB_Open(m_hSend) = 0
+		End Function
+
 		''===================================================================================================================================================
 		''		Name:		  ReleaseHandle()
 		''

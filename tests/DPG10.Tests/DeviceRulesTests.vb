@@ -1,0 +1,62 @@
+Imports App.Shared
+
+' The forms share one display and the rules share the module state, so tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class DeviceRulesTests
+
+    <Fact>
+    Public Sub ThePortNamesFirstCharacterPicksTheScaleRange()
+        AppGlobals.SetPortName("2AB")
+        Assert.Equal({1.0F, 9.0F, 10.0F, 99.0F, 100.0F, 1500.0F}, Limits(AppGlobals.Range))
+        AppGlobals.SetPortName("1AB")
+        Assert.Equal(999.0F, AppGlobals.Range.MaxLimit)
+        AppGlobals.SetPortName("3AB")
+        Assert.Equal({0.1F, 0.9F, 1.0F, 9.9F, 10.0F, 99.9F}, Limits(AppGlobals.Range))
+
+        AppGlobals.SetPortName("")
+        Assert.Equal(99.9F, AppGlobals.Range.MaxLimit)
+
+        AppGlobals.SetPortName("9AB")
+        Assert.Equal({0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F}, Limits(AppGlobals.Range))
+    End Sub
+
+    <Fact>
+    Public Sub ThePortNamesFirstCharacterPicksTheCurrentBorders()
+        Dim maximum As Integer = -1
+        Dim minimum As Single = -1
+
+        AppGlobals.PortName = ""
+        Assert.False(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.Equal(-1, maximum)
+        Assert.Equal(-1.0F, minimum)
+
+        AppGlobals.PortName = "2AB"
+        Assert.True(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.Equal(1500, maximum)
+        Assert.Equal(1.0F, minimum)
+
+        AppGlobals.PortName = "3AB"
+        Assert.True(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.Equal(100, maximum)
+        Assert.Equal(0.1F, minimum)
+    End Sub
+
+    <Fact>
+    Public Sub NumberChecksRejectNegativesTextAndZeroWhenItIsNotAllowed()
+        Assert.True(SystemHelpers.TryParseInt("0", True))
+        Assert.False(SystemHelpers.TryParseInt("0", False))
+        Assert.False(SystemHelpers.TryParseInt("-3", True))
+        Assert.False(SystemHelpers.TryParseInt("3.5", True))
+
+        Assert.True(SystemHelpers.TryParseSingle("0", True))
+        Assert.False(SystemHelpers.TryParseSingle("0", False))
+        Assert.False(SystemHelpers.TryParseSingle("-0.5", True))
+        Assert.False(SystemHelpers.TryParseSingle("abc", True))
+    End Sub
+
+    Private Shared Function Limits(ByVal range As AppGlobals.ScaleRange) As Single()
+        Return {range.Minimum, range.LowLimit, range.MidLimit, range.HighLimit, range.UpperLimit, range.MaxLimit}
+    End Function
+
+End Class

@@ -1,8 +1,5 @@
 Imports App.Shared
 
-' The forms share one display and the rules share the module state, so tests run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Public Class DeviceRulesTests
 
     <Fact>

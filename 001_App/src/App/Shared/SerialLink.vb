@@ -52,7 +52,7 @@ Friend Sub OpenPort(Newnum As String, Optional frm As Form = Nothing)
 
     PortOpenProcess(GetPort())
     ' Both checks only warn, and the command is sent whatever the user answers.
-    If CrcCheckBit(GetPort()) <> 0 Then SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8228), "", MsgBoxStyle.OkOnly)
+    If GetCrcCheckBit(GetPort()) <> 0 Then SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8228), "", MsgBoxStyle.OkOnly)
     If GetInputSize(GetPort()) <> 0 Then Reply = SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8301), "", MsgBoxStyle.OkOnly)
 
     LibSendCommand(GetPort(), Newnum)

@@ -30,10 +30,6 @@ Friend Module SerialPortCalls
         Return port.Parity
     End Function
 
-    Friend Function CrcCheckBit(ByVal port As SerialPort) As Integer
-        Return port.Parity
-    End Function
-
     Friend Sub PortNumChange(ByVal port As SerialPort, ByVal line As String)
         port.NewLine = line
     End Sub

@@ -81,7 +81,7 @@ Partial Module MeasurementRunner
             Case ResourceStrings.ReadResourceString(804)
                 componentIndex = 1
             Case ResourceStrings.ReadResourceString(815)
-                componentIndex = 22
+                componentIndex = 2
             Case ResourceStrings.ReadResourceString(826)
                 componentIndex = 3
             Case ResourceStrings.ReadResourceString(837)
@@ -683,7 +683,7 @@ Partial Module MeasurementRunner
         Dim lastIndexA, lastIndexM As Integer
         Dim upperIndex As Integer
         Dim success As Boolean
-        Dim firstIndex As Integer
+        Dim firstIndex, firstIndexA As Integer
         Dim phaseValue As Single
         Holder022.Run(RuntimeSettings.ApiRoot) 'clear
         'representation data
@@ -714,11 +714,11 @@ Partial Module MeasurementRunner
 #End Region
 #Region " delta_I_a direct output without filtering "
             'I a
-            firstIndex = 0
+            firstIndexA = 0
             lastIndexA = 0
             For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurr_aTab, 0) - 1
                 If RuntimeSettings.ApiRoot.sngCurr_aTab(index) <> 0S Then
-                    firstIndex = index  'erste != 0
+                    firstIndexA = index  'erste != 0
                     Exit For
                 End If
             Next
@@ -751,7 +751,7 @@ Partial Module MeasurementRunner
 
             With measurement
                 .Multiplier_L = RuntimeSettings.ApiRoot.lngIndMultiplikator
-                For point As Integer = firstIndex To upperIndex
+                For point As Integer = firstIndexA To upperIndex
                     phaseValue = RuntimeSettings.ApiRoot.sngL3ph_aTab(point) * .Multiplier_L
                     If phaseValue <> 0S Then
                         Holder129.Run(.I3Ph_a_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurr_aTab(point), measurement.Row3PhAngle), Nothing, Nothing, Holder083.State) 'true PMU value
@@ -809,7 +809,7 @@ Partial Module MeasurementRunner
                         Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) <> 0 And _
                         Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) <> 0 Then
                 'Serial info corrupt
-                AppGlobals.SetPortName(TextSlicer.Invoke(previousPort, 12, 3))
+                AppGlobals.SetPortName(previousPort)
                 ReportSequenceError(ResourceStrings.ReadResourceString(6386))
                 infoValid = False
             Else

@@ -55,8 +55,8 @@ Friend Module MessageLog
         Dim LStr As String
 
         For Each LStr In PipeCollection
-            ' The text before '>' is written as the line header, followed by the message.
-            Parts = LStr.Split(">"c)
+            ' The text before the first '>' is written as the line header, followed by the message.
+            Parts = LStr.Split(New Char() {">"c}, 2)
             Prefix = Parts(0)
             LStr = Parts(1)
             StrTemp = ""
@@ -98,52 +98,54 @@ Friend Module MessageLog
 
         Dim AnotherStreamReader As StreamReader = New StreamReader(DataFileName)
 
-        While Not AnotherStreamReader.EndOfStream
+        Try
+            While Not AnotherStreamReader.EndOfStream
 
-            Dim TotalCommand As String
-            Dim Str As String = AnotherStreamReader.ReadLine
+                Dim TotalCommand As String
+                Dim Str As String = AnotherStreamReader.ReadLine
 
-            If Str.StartsWith(ResourceStrings.ReadResourceString(371)) Then
-                TotalCommand = ResourceStrings.ReadResourceString(468)
-            ElseIf Str.StartsWith(ResourceStrings.ReadResourceString(387)) Then
-                TotalCommand = ResourceStrings.ReadResourceString(471)
-            Else
-                Dim Result As MsgBoxResult = MsgBox(ResourceStrings.ReadResourceString(474) & Str & ResourceStrings.ReadResourceString(465), MsgBoxStyle.OkOnly)
-                AnotherStreamReader.Close()
-                Return
-            End If
-
-            Position = InStr(Str, ResourceStrings.ReadResourceString(365))
-            ' InStr is 1-based, so the text starts two characters after the first character of the
-            ' separator.
-            Str = Str.Substring(Position + 1)
-
-            Position = 0
-            While Position < Len(Str)
-
-                TempChr = Str.Chars(Position)
-                If TempChr = ResourceStrings.ReadResourceString(400) Then
-
-                    ' One hex digit is read after the marker, then the marker, the digit and the
-                    ' closing character are skipped.
-                    TempChr = Str.Chars(Position + 1)
-                    TotalCommand = TotalCommand & Chr(Convert.ToInt32(CStr(TempChr), 16))
-                    Position = Position + 3
-
+                If Str.StartsWith(ResourceStrings.ReadResourceString(371)) Then
+                    TotalCommand = ResourceStrings.ReadResourceString(468)
+                ElseIf Str.StartsWith(ResourceStrings.ReadResourceString(387)) Then
+                    TotalCommand = ResourceStrings.ReadResourceString(471)
                 Else
-
-                    TotalCommand = TotalCommand & TempChr
-                    Position = Position + 1
-
+                    Dim Result As MsgBoxResult = MsgBox(ResourceStrings.ReadResourceString(474) & Str & ResourceStrings.ReadResourceString(465), MsgBoxStyle.OkOnly)
+                    AnotherStreamReader.Close()
+                    Return
                 End If
 
+                Position = InStr(Str, ResourceStrings.ReadResourceString(365))
+                ' InStr is 1-based, so the text starts two characters after the first character of
+                ' the separator.
+                Str = Str.Substring(Position + 1)
+
+                Position = 0
+                While Position < Len(Str)
+
+                    TempChr = Str.Chars(Position)
+                    If TempChr = ResourceStrings.ReadResourceString(400) Then
+
+                        ' The hex digits up to the closing character are read, then the marker, the
+                        ' digits and the closing character are skipped.
+                        Dim Closing As Integer = Str.IndexOf(ResourceStrings.ReadResourceString(403), Position + 1)
+                        TotalCommand = TotalCommand & Chr(Convert.ToInt32(Str.Substring(Position + 1, Closing - Position - 1), 16))
+                        Position = Closing + 1
+
+                    Else
+
+                        TotalCommand = TotalCommand & TempChr
+                        Position = Position + 1
+
+                    End If
+
+                End While
+
+                PipeCollection.Add(TotalCommand)
+
             End While
-
-            PipeCollection.Add(TotalCommand)
-
-        End While
-
-        AnotherStreamReader.Close()
+        Finally
+            AnotherStreamReader.Close()
+        End Try
         LineIndex = 1
 
     End Sub

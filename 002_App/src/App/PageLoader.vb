@@ -30,29 +30,31 @@ Module PageLoader
         Dim text As String
         Dim filePath As String = My.Application.Info.DirectoryPath & LiteralTable.GetText(118)
         Dim reader As StreamReader = New StreamReader(filePath)
-        While Not reader.EndOfStream
-            line = reader.ReadLine()
-            ' Lines shorter than 7 characters are skipped. The first 7 characters are the entry
-            ' code and the rest is its text.
-            If line.Length >= 7 Then
-                code = line.Substring(0, 7)
-                text = Trim(line.Substring(7))
-                code = code.Replace(LiteralTable.GetText(151), LiteralTable.GetText(154))
-                code = code.Replace(LiteralTable.GetText(157), LiteralTable.GetText(160))
-                If (code Like LiteralTable.GetText(163) And text Like LiteralTable.GetText(178)) = False Then
-                    GoTo NextBaseLine
-                End If
-                ' Drops the first and last character of the text.
-                text = text.Substring(1, text.Length - 2)
-                If text <> "" Then
-                    ' Adding a code that is already present throws, which ends the import.
-                    baseTexts.Add(text, code)
-                End If
+        Try
+            While Not reader.EndOfStream
+                line = reader.ReadLine()
+                ' Lines shorter than 7 characters are skipped. The first 7 characters are the
+                ' entry code and the rest is its text.
+                If line.Length >= 7 Then
+                    code = line.Substring(0, 7)
+                    text = Trim(line.Substring(7))
+                    code = code.Replace(LiteralTable.GetText(151), LiteralTable.GetText(154))
+                    code = code.Replace(LiteralTable.GetText(157), LiteralTable.GetText(160))
+                    If (code Like LiteralTable.GetText(163) And text Like LiteralTable.GetText(178)) = False Then
+                        GoTo NextBaseLine
+                    End If
+                    ' Drops the first and last character of the text.
+                    text = text.Substring(1, text.Length - 2)
+                    If text <> "" Then
+                        ' Adding a code that is already present throws, which ends the import.
+                        baseTexts.Add(text, code)
+                    End If
 NextBaseLine:
-            End If
-        End While
-
-        reader.Close()
+                End If
+            End While
+        Finally
+            reader.Close()
+        End Try
         reader.Dispose()
 
         reader = Nothing
@@ -62,31 +64,34 @@ NextBaseLine:
         If language = LiteralTable.GetText(185) Then
             filePath = My.Application.Info.DirectoryPath & LiteralTable.GetText(200)
             reader = New StreamReader(filePath)
-            While Not reader.EndOfStream
-                line = reader.ReadLine()
-                If line.Length >= 7 Then
-                    code = line.Substring(0, 7)
-                    text = Trim(line.Substring(7))
-                    code = code.Replace(LiteralTable.GetText(151), LiteralTable.GetText(154))
-                    code = code.Replace(LiteralTable.GetText(157), LiteralTable.GetText(160))
-                    If (code Like LiteralTable.GetText(163) And text Like LiteralTable.GetText(178)) = False Then
-                        GoTo NextTranslatedLine
-                    End If
-                    text = text.Substring(1, text.Length - 2)
+            Try
+                While Not reader.EndOfStream
+                    line = reader.ReadLine()
+                    If line.Length >= 7 Then
+                        code = line.Substring(0, 7)
+                        text = Trim(line.Substring(7))
+                        code = code.Replace(LiteralTable.GetText(151), LiteralTable.GetText(154))
+                        code = code.Replace(LiteralTable.GetText(157), LiteralTable.GetText(160))
+                        If (code Like LiteralTable.GetText(163) And text Like LiteralTable.GetText(178)) = False Then
+                            GoTo NextTranslatedLine
+                        End If
+                        text = text.Substring(1, text.Length - 2)
 
-                    ' Every code in this file must also appear in the base file, because indexing
-                    ' a Collection by a missing key throws.
-                    If translations.Contains(CStr(baseTexts(code))) = False Then
-                        translations.Add(text, CStr(baseTexts(code)))
-                    End If
-                    If originals.Contains(text) = False Then
-                        originals.Add(baseTexts(code), text)
-                    End If
+                        ' Every code in this file must also appear in the base file, because
+                        ' indexing a Collection by a missing key throws.
+                        If translations.Contains(CStr(baseTexts(code))) = False Then
+                            translations.Add(text, CStr(baseTexts(code)))
+                        End If
+                        If originals.Contains(text) = False Then
+                            originals.Add(baseTexts(code), text)
+                        End If
 
 NextTranslatedLine:
-                End If
-            End While
-            reader.Close()
+                    End If
+                End While
+            Finally
+                reader.Close()
+            End Try
             reader.Dispose()
 
             reader = Nothing
@@ -116,7 +121,7 @@ NextTranslatedLine:
             result = result.Remove(position, 2)
 
             result = result.Substring(0, position) & args(argIndex) & result.Substring(position)
-            position = result.IndexOf(LiteralTable.GetText(233))
+            position = result.IndexOf(LiteralTable.GetText(233), position + args(argIndex).Length)
         Loop
 
         result = result.Replace(LiteralTable.GetText(236), LiteralTable.GetText(76))

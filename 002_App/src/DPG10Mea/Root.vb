@@ -514,12 +514,12 @@ Public Partial Class Root
         'restliches Feld mit 0 überschreiben
         For ICount = 0 To lngI0_neu - 1
             sngI_neu(ICount) = 0
-            sngU_norm(ICount) = 0
+            If ICount < lngUdt0_neu Then sngU_norm(ICount) = 0
         Next ICount
 
         For ICount = lngI1_neu + 1 To 4100
             sngI_neu(ICount) = 0
-            sngU_norm(ICount) = 0
+            If ICount > lngUdt1_neu Then sngU_norm(ICount) = 0
         Next ICount
 
         Dim iFaktor_AndH_MaxAbl As Integer = 25
@@ -548,13 +548,13 @@ Public Partial Class Root
 
         ' The no-signal test must come first, since anything below 1/50 of sngCurrFaktor is also
         ' below 1/5. Example: with sngCurrFaktor 10, a peak below 0.2 is no signal, and from 0.2
-        ' up to 2 it is reported as overload.
+        ' up to 2 it is reported as too low.
         If sngIMax < sngCurrFaktor / 50 Then
             ShowNoSignalError()
             Return False
         End If
         If sngIMax < sngCurrFaktor / 5 Then
-            ShowOverloadError()
+            ShowLowCurrentError()
             Return False
         End If
 
@@ -764,7 +764,7 @@ Public Partial Class Root
         Dialogs.WriteToLogFile(s)
     End Sub
 
-    Friend Sub ShowOverloadError()
+    Friend Sub ShowLowCurrentError()
         Dim s As String = PageLoader.LookupMessage("")
         Dialogs.ShowMessage(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.Exclamation)
 
@@ -838,12 +838,11 @@ Public Partial Class Root
         Public ReadOnly [Step] As Integer
 
         Public Sub New(ByVal pValues() As Single, ByVal pSecondaryValues() As Single, ByVal pSampleInterval As Single, ByVal pRawValues() As Single, ByVal pStartIndex As Integer, ByVal pEndIndex As Integer, ByVal pOffset As Integer, ByVal pStep As Integer)
-            ' The arrays are stored by reference, not copied, and they replace the declared
-            ' 4101-element arrays. ReadOnly fixes only the reference, not the contents.
-            Values = pValues
-            SecondaryValues = pSecondaryValues
+            ' The arrays are copied, so later changes to the caller's arrays don't reach them.
+            Values = DirectCast(pValues.Clone(), Single())
+            SecondaryValues = DirectCast(pSecondaryValues.Clone(), Single())
             SampleInterval = pSampleInterval
-            RawValues = pRawValues
+            RawValues = DirectCast(pRawValues.Clone(), Single())
             StartIndex = pStartIndex
             EndIndex = pEndIndex
             Offset = pOffset

@@ -189,21 +189,21 @@ namespace DPG10Mea
 			sngMaxCurr = 0;
 			sngWid = 0;
 			
-			Array.Clear(sngDeltaQ, 0, sngDeltaQ.GetUpperBound(0));
-			Array.Clear(sngDeltaFluss, 0, sngDeltaFluss.GetUpperBound(0));
-			Array.Clear(sngFluss, 0, sngFluss.GetUpperBound(0));
-			Array.Clear(sngErregung, 0, sngErregung.GetUpperBound(0));
-			Array.Clear(sngIMittel, 0, sngIMittel.GetUpperBound(0));
+			Array.Clear(sngDeltaQ, 0, sngDeltaQ.GetLength(0));
+			Array.Clear(sngDeltaFluss, 0, sngDeltaFluss.GetLength(0));
+			Array.Clear(sngFluss, 0, sngFluss.GetLength(0));
+			Array.Clear(sngErregung, 0, sngErregung.GetLength(0));
+			Array.Clear(sngIMittel, 0, sngIMittel.GetLength(0));
 			
-			Array.Clear(sngCurrFiltTab, 0, sngCurrFiltTab.GetUpperBound(0));
-			Array.Clear(sngCurrFiltTab_Amp, 0, sngCurrFiltTab_Amp.GetUpperBound(0));
-			Array.Clear(sngIndITab, 0, sngIndITab.GetUpperBound(0));
-			Array.Clear(sngIndITab_Amp, 0, sngIndITab_Amp.GetUpperBound(0));
+			Array.Clear(sngCurrFiltTab, 0, sngCurrFiltTab.GetLength(0));
+			Array.Clear(sngCurrFiltTab_Amp, 0, sngCurrFiltTab_Amp.GetLength(0));
+			Array.Clear(sngIndITab, 0, sngIndITab.GetLength(0));
+			Array.Clear(sngIndITab_Amp, 0, sngIndITab_Amp.GetLength(0));
 			
-			Array.Clear(sngIndUTab, 0, sngIndUTab.GetUpperBound(0));
-			Array.Clear(sngIndUTab_Amp, 0, sngIndUTab_Amp.GetUpperBound(0));
-			Array.Clear(sngUdtTab, 0, sngUdtTab.GetUpperBound(0));
-			Array.Clear(sngUdtTab_Amp, 0, sngUdtTab_Amp.GetUpperBound(0));
+			Array.Clear(sngIndUTab, 0, sngIndUTab.GetLength(0));
+			Array.Clear(sngIndUTab_Amp, 0, sngIndUTab_Amp.GetLength(0));
+			Array.Clear(sngUdtTab, 0, sngUdtTab.GetLength(0));
+			Array.Clear(sngUdtTab_Amp, 0, sngUdtTab_Amp.GetLength(0));
 		}
 		
 		// *******************************************************************************************
@@ -216,13 +216,13 @@ namespace DPG10Mea
 			Set3PhRitzForm ritzform1;
 			Set3PhRitzForm ritzform2;
 
-			Array.Clear(sngL3ph_1Tab, 0, sngL3ph_1Tab.GetUpperBound(0));
-			Array.Clear(sngL3ph_2Tab, 0, sngL3ph_2Tab.GetUpperBound(0));
-			Array.Clear(sngL3ph_3Tab, 0, sngL3ph_3Tab.GetUpperBound(0));
+			Array.Clear(sngL3ph_1Tab, 0, sngL3ph_1Tab.GetLength(0));
+			Array.Clear(sngL3ph_2Tab, 0, sngL3ph_2Tab.GetLength(0));
+			Array.Clear(sngL3ph_3Tab, 0, sngL3ph_3Tab.GetLength(0));
 			
-			Array.Clear(sngCurr_1Tab, 0, sngCurr_1Tab.GetUpperBound(0));
-			Array.Clear(sngCurr_2Tab, 0, sngCurr_2Tab.GetUpperBound(0));
-			Array.Clear(sngCurr_3Tab, 0, sngCurr_3Tab.GetUpperBound(0));
+			Array.Clear(sngCurr_1Tab, 0, sngCurr_1Tab.GetLength(0));
+			Array.Clear(sngCurr_2Tab, 0, sngCurr_2Tab.GetLength(0));
+			Array.Clear(sngCurr_3Tab, 0, sngCurr_3Tab.GetLength(0));
 
 			Set3PhVerlust verlust = new Set3PhVerlust(sngMaxCurr, sngMaxVolt, psngF0);
 
@@ -246,11 +246,11 @@ namespace DPG10Mea
 			intUEnde = 0;
 			intDynStart = 0;
 			intDynEnde = 0;
-			Array.Clear(sngDeltaQ, 0, sngDeltaQ.GetUpperBound(0));
-			Array.Clear(sngIMittel, 0, sngIMittel.GetUpperBound(0));
-			Array.Clear(sngDeltaFluss, 0, sngDeltaFluss.GetUpperBound(0));
-			Array.Clear(sngFluss, 0, sngFluss.GetUpperBound(0));
-			Array.Clear(sngErregung, 0, sngErregung.GetUpperBound(0));
+			Array.Clear(sngDeltaQ, 0, sngDeltaQ.GetLength(0));
+			Array.Clear(sngIMittel, 0, sngIMittel.GetLength(0));
+			Array.Clear(sngDeltaFluss, 0, sngDeltaFluss.GetLength(0));
+			Array.Clear(sngFluss, 0, sngFluss.GetLength(0));
+			Array.Clear(sngErregung, 0, sngErregung.GetLength(0));
 			
 			if (MesswerteAufbereiten(true, pAnzWerte, pFirmware, pSngCurrFaktor, pSngVoltFaktor, 0, 0, pSngCurrRoh_Messung2, pSngVoltRoh_Messung2, ref intMesswerte2, ref intMesswerte2, ref intMesswerte2, ref intMesswerte2, ref intMesswerte2, ref intMesswerte2, ref intMesswerte2, 0, 0) == false)
 				return 1;
@@ -740,18 +740,18 @@ namespace DPG10Mea
 				sngSchr[i] = sngSchr[i] / intUsgn;
 			}
 			
-			// Everything outside the filtered current range is zeroed, so the crossing search and
-			// the maxima see no stale values.
+			// Everything outside each filtered range is zeroed, so the crossing search and the
+			// maxima see no stale values.
 			var loopTo14 = checked(intIStart - 1);
 			for (int i = 0; i <= loopTo14; i++)
 			{
 				sngIMittel[i] = 0;
-				sngSchr[i] = 0;
+				if (i < intUStart) sngSchr[i] = 0;
 			}
 			for (int i = checked(intIEnde + 1); i <= 4100; i++)
 			{
 				sngIMittel[i] = 0;
-				sngSchr[i] = 0;
+				if (i > intUEnde) sngSchr[i] = 0;
 			}
 			intStart = 25;
 			// The derivative step is Fix(active/50) samples. The dynamic range is shrunk by that
@@ -1155,7 +1155,7 @@ namespace DPG10Mea
 					}
 					else
 					{
-						MsgBoxResult messageBoxResult = Globals.MsgBox(TextKeys.Msg.StString48, "", MsgBoxStyle.OkOnly);
+						MsgBoxResult messageBoxResult = Globals.MsgBox(Texts.GetString(TextKeys.Msg.StString48), "", MsgBoxStyle.OkOnly);
                     }
 				}
 			}

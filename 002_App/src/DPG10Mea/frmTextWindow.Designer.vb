@@ -50,6 +50,7 @@ Partial Class frmTextWindow
         Me.Name = "frmTextWindow"
         Me.Text = ""
         Me.ShowInTaskbar = False
+        Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub

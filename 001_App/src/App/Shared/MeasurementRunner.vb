@@ -29,16 +29,16 @@ Partial Module MeasurementRunner
     ''' </summary>
     Private Sub ShowProgress(ByVal maximum As Integer)
         If Not AppGlobals.ProgressGauge Is Nothing Then
-            Holder095.Run(AppGlobals.ProgressGauge, 0)
-            Holder143.Run(AppGlobals.ProgressGauge, maximum)
-            Holder014.Run(AppGlobals.ProgressGauge, 0)
-            Holder065.Run(AppGlobals.ProgressGauge, True)
+            AppGlobals.ProgressGauge.Minimum = 0
+            AppGlobals.ProgressGauge.Maximum = maximum
+            AppGlobals.ProgressGauge.Value = 0
+            AppGlobals.ProgressGauge.Visible = True
         End If
     End Sub
 
     Private Sub SetProgress(ByVal value As Integer)
         If Not AppGlobals.ProgressGauge Is Nothing Then
-            Holder014.Run(AppGlobals.ProgressGauge, value)
+            AppGlobals.ProgressGauge.Value = value
         End If
     End Sub
 
@@ -46,15 +46,15 @@ Partial Module MeasurementRunner
         If Not AppGlobals.ProgressGauge Is Nothing Then
             ' Jumps to the gauge's own maximum, so the bar shows full even when fewer steps were
             ' reported.
-            Holder014.Run(AppGlobals.ProgressGauge, GaugeMaximumReader.Run(AppGlobals.ProgressGauge))
-            Holder065.Run(AppGlobals.ProgressGauge, False)
+            AppGlobals.ProgressGauge.Value = AppGlobals.ProgressGauge.Maximum
+            AppGlobals.ProgressGauge.Visible = False
         End If
     End Sub
 
 #Region " Test sequence: Write error message on screen/LogProt "
     'LogProtokoll
     Private Sub LogMessage(ByVal message As String)
-        RuntimeSettings.SendToTarget(Holder035.Invoke(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(791)), ResourceStrings.ReadResourceString(365), message), False)
+        RuntimeSettings.SendToTarget(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(791)) & ResourceStrings.ReadResourceString(365) & message, False)
     End Sub
 
     'Display error message on screen
@@ -70,10 +70,10 @@ Partial Module MeasurementRunner
         Dim errorCode As String
         Dim messageTemplate As String
         ' One slot; only index 0 is filled, with the component text.
-        Dim componentArgs() As String = StringArrayFactory.Create(1) 'single content
+        Dim componentArgs(0) As String 'single content
         Dim messageText As String
 
-        errorText = TextSlicer.Invoke(errorText, 1, 5)
+        errorText = Mid(errorText, 1, 5)
         errorCode = errorText
         ' Option Compare Text makes these Case matches ignore letter case. An unknown code falls
         ' to index 0 and still produces a message.
@@ -98,7 +98,7 @@ Partial Module MeasurementRunner
                 componentIndex = 0
         End Select
         messageTemplate = ResourceStrings.ReadResourceString(892)
-        componentArgs(0) = Holder096.Invoke(componentIndex)
+        componentArgs(0) = CStr(componentIndex)
         messageText = RuntimeSettings.FormatText(messageTemplate, componentArgs)
         ShowError(messageText, RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1013)), MsgBoxStyle.Exclamation)
         ' The log gets only the five-character code, not the formatted text shown on screen.
@@ -124,13 +124,13 @@ Partial Module MeasurementRunner
         If useDefault = True Then
             command = ResourceStrings.ReadResourceString(1428)
         Else
-            command = Holder035.Invoke(ResourceStrings.ReadResourceString(1445), ValueFormatter.Invoke(RuntimeSettings.ApiRoot.sngMaxVolt, ResourceStrings.ReadResourceString(1454)), ResourceStrings.ReadResourceString(1461))
+            command = ResourceStrings.ReadResourceString(1445) & Format(RuntimeSettings.ApiRoot.sngMaxVolt, ResourceStrings.ReadResourceString(1454)) & ResourceStrings.ReadResourceString(1461)
         End If
 
         SendCommand(command)
         ' The 8 matches the echo length checked below. The setters pair 8, 9, 9, 11 and 5 this
         ' way, and each reads the device error text from one past its echo.
-        response = Holder088.Invoke(8)
+        response = Space(8)
 
         ReceiveSimple(response, "", False)
         ' The wait ends before the reply is checked, so the failure returns below never leave it
@@ -138,12 +138,12 @@ Partial Module MeasurementRunner
         EndWait(ResourceStrings.ReadResourceString(1395))
         ' The echo is checked before the error marker. The error slice (9, 10) starts right after
         ' the 8-character echo.
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 8), command, True) <> 0 Then
+        If String.Compare(Mid(response, 1, 8), command, True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1464)))
             AdjustInjectionLow = False
-        ElseIf Holder073.Run(response, ResourceStrings.ReadResourceString(1493)) Then
+        ElseIf response.Contains(ResourceStrings.ReadResourceString(1493)) Then
             'Handbedienung
-            ShowDeviceError(TextSlicer.Invoke(response, 9, 10))
+            ShowDeviceError(Mid(response, 9, 10))
             AdjustInjectionLow = False
         Else
             AdjustInjectionLow = True
@@ -170,21 +170,21 @@ Partial Module MeasurementRunner
         Else
             ' The same PortName prefix check gives the 29 to 3000 width range in SetWidthLimits.
             ' currentSetting is a Long, so no fraction reaches the command.
-            currentSetting = Holder086.Invoke(Holder117.Invoke(Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 10, RuntimeSettings.ApiRoot.sngMaxCurr))
-            command = Holder035.Invoke(ResourceStrings.ReadResourceString(1546), ValueFormatter.Invoke(currentSetting, ResourceStrings.ReadResourceString(1555)), ResourceStrings.ReadResourceString(1461))
+            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 10, RuntimeSettings.ApiRoot.sngMaxCurr))
+            command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
-        response = Holder088.Invoke(9)
+        response = Space(9)
 
         ReceiveSimple(response, "", False)
         EndWait(ResourceStrings.ReadResourceString(1500))
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 9), command, True) <> 0 Then
+        If String.Compare(Mid(response, 1, 9), command, True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1564)))
             Return False
         End If
-        If Holder073.Run(response, ResourceStrings.ReadResourceString(1493)) Then
+        If response.Contains(ResourceStrings.ReadResourceString(1493)) Then
             'Handbedienung
-            ShowDeviceError(TextSlicer.Invoke(response, 10, 10))
+            ShowDeviceError(Mid(response, 10, 10))
             Return False
         End If
         Return True
@@ -202,21 +202,21 @@ Partial Module MeasurementRunner
         Else
             ' The factor is 1.7 over the low setting. With sngMaxCurr 2 the value is 3.4, or 34 on
             ' the times-ten branch, and the Long cannot keep the .4.
-            currentSetting = Holder086.Invoke(Holder117.Invoke(Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7 * 10, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7))
-            command = Holder035.Invoke(ResourceStrings.ReadResourceString(1546), ValueFormatter.Invoke(currentSetting, ResourceStrings.ReadResourceString(1555)), ResourceStrings.ReadResourceString(1461))
+            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7 * 10, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7))
+            command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
-        response = Holder088.Invoke(9)
+        response = Space(9)
 
         ReceiveSimple(response, "", False)
         EndWait(ResourceStrings.ReadResourceString(1500))
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 9), command, True) <> 0 Then
+        If String.Compare(Mid(response, 1, 9), command, True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1564)))
             Return False
         End If
-        If Holder073.Run(response, ResourceStrings.ReadResourceString(1493)) Then
+        If response.Contains(ResourceStrings.ReadResourceString(1493)) Then
             'Handbedienung
-            ShowDeviceError(TextSlicer.Invoke(response, 10, 10))
+            ShowDeviceError(Mid(response, 10, 10))
             Return False
         End If
         Return True
@@ -235,19 +235,19 @@ Partial Module MeasurementRunner
         Else
             ' Worked example: udSetpoint 500 gives 500 / 1.08507 - 4, about 456.8. Until a Load
             ' function has run, udSetpoint is 0 and the value is -4.
-            command = Holder035.Invoke(ResourceStrings.ReadResourceString(1635), ValueFormatter.Invoke(udSetpoint / 1.08507 - 4, ResourceStrings.ReadResourceString(1644)), ResourceStrings.ReadResourceString(1461))
+            command = ResourceStrings.ReadResourceString(1635) & Format(udSetpoint / 1.08507 - 4, ResourceStrings.ReadResourceString(1644)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
-        response = Holder088.Invoke(11)
+        response = Space(11)
 
         ReceiveSimple(response, "", False)
         EndWait(ResourceStrings.ReadResourceString(1587))
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 11), command, True) <> 0 Then
+        If String.Compare(Mid(response, 1, 11), command, True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1657)))
             AdjustUd = False
-        ElseIf Holder073.Run(response, ResourceStrings.ReadResourceString(1493)) Then
+        ElseIf response.Contains(ResourceStrings.ReadResourceString(1493)) Then
             'Handbedienung
-            ShowDeviceError(TextSlicer.Invoke(response, 12, 10))
+            ShowDeviceError(Mid(response, 12, 10))
             AdjustUd = False
         Else
             AdjustUd = True
@@ -264,7 +264,7 @@ Partial Module MeasurementRunner
 
         logText = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1678))
         ' Logging is skipped only for the function matched by resource 1725.
-        If Holder130.Invoke(testFunction, ResourceStrings.ReadResourceString(1725), True) <> 0 Then
+        If String.Compare(testFunction, ResourceStrings.ReadResourceString(1725), True) <> 0 Then
             RuntimeSettings.SendToTarget(logText, False)
         End If
 
@@ -283,15 +283,15 @@ Partial Module MeasurementRunner
         BeginWait(ResourceStrings.ReadResourceString(1766), RuntimeSettings.PollInterval)
         SendCommand(command)
 
-        response = Holder088.Invoke(5)
+        response = Space(5)
         ReceiveSimple(response, "", False)
         EndWait(ResourceStrings.ReadResourceString(1766))
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 5), command, True) <> 0 Then
+        If String.Compare(Mid(response, 1, 5), command, True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(1793)))
             SetMeasurementType = False
-        ElseIf Holder073.Run(response, ResourceStrings.ReadResourceString(1493)) Then
+        ElseIf response.Contains(ResourceStrings.ReadResourceString(1493)) Then
             'Handbedienung
-            ShowDeviceError(TextSlicer.Invoke(response, 6, 10))
+            ShowDeviceError(Mid(response, 6, 10))
             SetMeasurementType = False
         Else
             SetMeasurementType = True
@@ -344,8 +344,8 @@ Partial Module MeasurementRunner
     ''' real widths only by range.
     ''' </summary>
     Private Function MeasureWidth() As Single
-        BetaInstanceHolder.Invoke()
-        ThreadSleeper.Invoke(10)
+        Application.DoEvents()
+        Threading.Thread.Sleep(10)
         Dim doneText As String
         Dim scale As Single
         Dim rangePrompt As String
@@ -355,8 +355,8 @@ Partial Module MeasurementRunner
         Dim result As Single
 
         doneText = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(2040))
-        confirmPrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2079), SingleFormatter.Invoke(widthNominal))
-        rangePrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2879), SingleFormatter.Invoke(widthMin), SingleFormatter.Invoke(widthMax))
+        confirmPrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2079), CStr(widthNominal))
+        rangePrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2879), CStr(widthMin), CStr(widthMax))
         confirmTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3047))
         inputTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3096))
 
@@ -370,9 +370,9 @@ Partial Module MeasurementRunner
         End If
         BeginWait(ResourceStrings.ReadResourceString(3180), RuntimeSettings.ResponseTimeout)
         ' 18 covers the last frame marker at slice (17, 2).
-        response = Holder088.Invoke(18)
+        response = Space(18)
         ReceiveQuiet(response, "", False)
-        response = Holder052.Invoke(response, ResourceStrings.ReadResourceString(3175))
+        response = response & ResourceStrings.ReadResourceString(3175)
         EndWait(ResourceStrings.ReadResourceString(3180))
         ' Set to ShortDelay in both modes, not back to the value it had before this call.
         RuntimeSettings.DefaultDelay = RuntimeSettings.ShortDelay
@@ -383,27 +383,27 @@ Partial Module MeasurementRunner
 
         ' The reply is accepted only with all three fixed markers in place. The measured field
         ' sits between them at slice (13, 4). Or evaluates all three comparisons.
-        If Holder130.Invoke(TextSlicer.Invoke(response, 1, 2), ResourceStrings.ReadResourceString(3217), True) <> 0 Or _
-                Holder130.Invoke(TextSlicer.Invoke(response, 10, 3), ResourceStrings.ReadResourceString(3222), True) <> 0 Or _
-                Holder130.Invoke(TextSlicer.Invoke(response, 17, 2), ResourceStrings.ReadResourceString(3175), True) <> 0 Then
+        If String.Compare(Mid(response, 1, 2), ResourceStrings.ReadResourceString(3217), True) <> 0 Or _
+                String.Compare(Mid(response, 10, 3), ResourceStrings.ReadResourceString(3222), True) <> 0 Or _
+                String.Compare(Mid(response, 17, 2), ResourceStrings.ReadResourceString(3175), True) <> 0 Then
             ReportSequenceError(RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3180)))
             result = 9998S
-        ElseIf Holder130.Invoke(TextSlicer.Invoke(response, 13, 4), ResourceStrings.ReadResourceString(3229), True) = 0 Then
+        ElseIf String.Compare(Mid(response, 13, 4), ResourceStrings.ReadResourceString(3229), True) = 0 Then
             'Handbedienung
             If RuntimeSettings.IsReady = True Then
-                If MessagePrompt.Invoke(confirmPrompt, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, confirmTitle) = MsgBoxResult.No Then
+                If MsgBox(confirmPrompt, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, confirmTitle) = MsgBoxResult.No Then
                     result = 9999S
                 Else
                     ' Repeats until the entry is numeric and within widthMin to widthMax, both
                     ' ends included. An empty entry ends with 9999; non-numeric text asks again.
                     Do
-                        response = Holder019.Invoke(rangePrompt, inputTitle, "", -1, -1)
-                        If Holder130.Invoke(response, "", True) = 0 Then
+                        response = InputBox(rangePrompt, inputTitle, "", -1, -1)
+                        If String.Compare(response, "", True) = 0 Then
                             result = 9999S
                             Exit Do
                         End If
-                        If NumericCheck.Invoke(response) Then
-                            result = SingleParser.Invoke(response)
+                        If IsNumeric(response) Then
+                            result = CSng(response)
                             If Not (result > widthMax Or result < widthMin) Then
                                 Exit Do
                             End If
@@ -417,21 +417,21 @@ Partial Module MeasurementRunner
         Else
             ' scale starts at 0 and stays 0 when the port prefix matches neither branch, which
             ' makes the result 0.
-            If Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
+            If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
                 ' If slices (3, 2) and (6, 4) read together as 123456, scale is 12.3456. The next
                 ' branch uses slices (3, 1) and (5, 5) over 100000, so the same digits would give
                 ' 1.23456.
-                scale = SingleParser.Invoke(Holder052.Invoke(TextSlicer.Invoke(response, 3, 2), TextSlicer.Invoke(response, 6, 4))) / 10000S
-            ElseIf Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Or Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
-                scale = SingleParser.Invoke(Holder052.Invoke(TextSlicer.Invoke(response, 3, 1), TextSlicer.Invoke(response, 5, 5))) / 100000F
+                scale = CSng(Mid(response, 3, 2) & Mid(response, 6, 4)) / 10000S
+            ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Or String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
+                scale = CSng(Mid(response, 3, 1) & Mid(response, 5, 5)) / 100000F
             End If
             ' Worked example: field 2048, ZeroOffset 0, sngGainU 1 and scale 3 give 2048 * 3 /
             ' 4096 = 1.5. ZeroOffset is added before any scaling.
-            result = (SingleParser.Invoke(TextSlicer.Invoke(response, 13, 4)) + ZeroOffset) * RuntimeSettings.ApiRoot.sngGainU * scale / 4096S
+            result = (CSng(Mid(response, 13, 4)) + ZeroOffset) * RuntimeSettings.ApiRoot.sngGainU * scale / 4096S
             RuntimeSettings.SendToTarget(doneText, False)
             'X1-X4 zurueckparken
-            BetaInstanceHolder.Invoke()
-            ThreadSleeper.Invoke(10)
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
         End If
         Return result
 
@@ -456,7 +456,7 @@ Partial Module MeasurementRunner
         Dim firstIndex, lastIndex As Integer
         Dim secValue As Single
         Dim success As Boolean
-        Holder022.Run(RuntimeSettings.ApiRoot) 'clear
+        RuntimeSettings.ApiRoot.ClearFuerMessung() 'clear
 
         'representation data
         RuntimeSettings.ApiRoot.sngMaxCurr = maxCurrent
@@ -473,13 +473,13 @@ Partial Module MeasurementRunner
             ' entry is nonzero, both indexes stay 0 and index 0 is still copied.
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -492,24 +492,24 @@ Partial Module MeasurementRunner
                     ' value lists equal in length and index-aligned.
                     incValue = RuntimeSettings.ApiRoot.sngIndITab(point) * .Multiplier_L
                     If incValue <> 0S Then
-                        Holder129.Run(.I_inc_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.IncrementRowL), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LI_inc_Values, incValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I_inc_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.IncrementRowL)) 'true PMU value
+                        .LI_inc_Values.Add(incValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I_inc_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LI_inc_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I_inc_Values.Add(0)
+                        .LI_inc_Values.Add(0)
                     End If
                 Next
             End With
 
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -521,11 +521,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To lastIndex
                     secValue = RuntimeSettings.ApiRoot.sngIndITab_Amp(point) * .Multiplier_L
                     If secValue <> 0S Then
-                        Holder129.Run(.I_sec_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp(point), measurement.IncrementRowL), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LI_sec_Values, secValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I_sec_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurrFiltTab_Amp(point), measurement.IncrementRowL)) 'true PMU value
+                        .LI_sec_Values.Add(secValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I_sec_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LI_sec_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I_sec_Values.Add(0)
+                        .LI_sec_Values.Add(0)
                     End If
                 Next
             End With
@@ -535,13 +535,13 @@ Partial Module MeasurementRunner
 #Region " Upc: direct output without filtering "
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngUdtTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngUdtTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngUdtTab(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngUdtTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngUdtTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngUdtTab(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -554,24 +554,24 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To lastIndex
                     incValue = RuntimeSettings.ApiRoot.sngIndUTab(point) * .Multiplier_L
                     If incValue <> 0S Then
-                        Holder129.Run(.SUdt_inc_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngUdtTab(point) * .Multiplier_LSUdt, measurement.IncrementRowLSUdt), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LSUdt_inc_Values, incValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .SUdt_inc_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngUdtTab(point) * .Multiplier_LSUdt, measurement.IncrementRowLSUdt)) 'true PMU value
+                        .LSUdt_inc_Values.Add(incValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.SUdt_inc_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LSUdt_inc_Values, 0, Nothing, Nothing, Holder083.State)
+                        .SUdt_inc_Values.Add(0)
+                        .LSUdt_inc_Values.Add(0)
                     End If
                 Next
             End With
 
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngUdtTab_Amp, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngUdtTab_Amp.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngUdtTab_Amp(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngUdtTab_Amp, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngUdtTab_Amp.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngUdtTab_Amp(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -582,11 +582,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To lastIndex
                     secValue = RuntimeSettings.ApiRoot.sngIndUTab_Amp(point) * .Multiplier_L
                     If secValue <> 0S Then
-                        Holder129.Run(.SUdt_sec_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngUdtTab_Amp(point) * .Multiplier_LSUdt, measurement.IncrementRowLSUdt), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LSUdt_sec_Values, secValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .SUdt_sec_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngUdtTab_Amp(point) * .Multiplier_LSUdt, measurement.IncrementRowLSUdt)) 'true PMU value
+                        .LSUdt_sec_Values.Add(secValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.SUdt_sec_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LSUdt_sec_Values, 0, Nothing, Nothing, Holder083.State)
+                        .SUdt_sec_Values.Add(0)
+                        .LSUdt_sec_Values.Add(0)
                     End If
                 Next
             End With
@@ -595,7 +595,7 @@ Partial Module MeasurementRunner
 #Region " W: direct output without filtering "
             measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
             ' Must stay after the Iw block, since it reads I_inc_Values filled there.
-            Dim pulseAccepted As Boolean = PulseDurationUpdater.Run(RuntimeSettings.ApiRoot, 6, measurement.UsedPulseDuration, Holder023.Run(measurement.I_inc_Values, Holder119.Run(measurement.I_inc_Values)))
+            RuntimeSettings.ApiRoot.GetInternalValue(6, measurement.UsedPulseDuration, measurement.I_inc_Values(measurement.I_inc_Values.Count))
 
 #End Region
 
@@ -603,13 +603,13 @@ Partial Module MeasurementRunner
             ' Recomputes the bounds over sngCurrFiltTab that the Iw block used.
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -620,11 +620,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To lastIndex
                     psiValue = RuntimeSettings.ApiRoot.sngPsiITab(point) * .Multiplier_Psi
                     If psiValue <> 0S Then
-                        Holder129.Run(.I_Psi_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.SecondaryRowL), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.PsiI_Values, psiValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I_Psi_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.SecondaryRowL)) 'true PMU value
+                        .PsiI_Values.Add(psiValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I_Psi_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.PsiI_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I_Psi_Values.Add(0)
+                        .PsiI_Values.Add(0)
                     End If
                 Next
             End With
@@ -633,13 +633,13 @@ Partial Module MeasurementRunner
 #Region " Co: direct output without filtering "
             firstIndex = 0
             lastIndex = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurrFiltTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurrFiltTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurrFiltTab(index) <> 0S Then
                     lastIndex = index  'letzte != 0
                     Exit For
@@ -651,11 +651,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To lastIndex
                     incValue = RuntimeSettings.ApiRoot.sngCoITab(point) * .Multiplier_Co
                     If incValue <> 0S Then
-                        Holder129.Run(.I_Co_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.SecondaryRowLSUdt), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.CoI_Values, incValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I_Co_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurrFiltTab(point), measurement.SecondaryRowLSUdt)) 'true PMU value
+                        .CoI_Values.Add(incValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I_Co_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.CoI_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I_Co_Values.Add(0)
+                        .CoI_Values.Add(0)
                     End If
                 Next
             End With
@@ -685,7 +685,7 @@ Partial Module MeasurementRunner
         Dim success As Boolean
         Dim firstIndex, firstIndexA As Integer
         Dim phaseValue As Single
-        Holder022.Run(RuntimeSettings.ApiRoot) 'clear
+        RuntimeSettings.ApiRoot.ClearFuerMessung() 'clear
         'representation data
         RuntimeSettings.ApiRoot.sngMaxCurr = maxCurrent
         RuntimeSettings.ApiRoot.sngMaxVolt = maxVoltage
@@ -699,13 +699,13 @@ Partial Module MeasurementRunner
 #Region " I_m direct output without filtering "
             firstIndex = 0
             lastIndexM = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurr_mTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurr_mTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurr_mTab(index) <> 0S Then
                     firstIndex = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurr_mTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurr_mTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurr_mTab(index) <> 0S Then
                     lastIndexM = index  'letzte != 0
                     Exit For
@@ -716,13 +716,13 @@ Partial Module MeasurementRunner
             'I a
             firstIndexA = 0
             lastIndexA = 0
-            For index As Integer = 0 To Holder045.Run(RuntimeSettings.ApiRoot.sngCurr_aTab, 0) - 1
+            For index As Integer = 0 To RuntimeSettings.ApiRoot.sngCurr_aTab.GetLength(0) - 1
                 If RuntimeSettings.ApiRoot.sngCurr_aTab(index) <> 0S Then
                     firstIndexA = index  'erste != 0
                     Exit For
                 End If
             Next
-            For index As Integer = Holder045.Run(RuntimeSettings.ApiRoot.sngCurr_aTab, 0) - 1 To 0 Step -1
+            For index As Integer = RuntimeSettings.ApiRoot.sngCurr_aTab.GetLength(0) - 1 To 0 Step -1
                 If RuntimeSettings.ApiRoot.sngCurr_aTab(index) <> 0S Then
                     lastIndexA = index  'letzte != 0
                     Exit For
@@ -737,11 +737,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndex To upperIndex
                     phaseValue = RuntimeSettings.ApiRoot.sngL3ph_mTab(point) * .Multiplier_L
                     If phaseValue <> 0S Then
-                        Holder129.Run(.I3Ph_m_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurr_mTab(point), measurement.Row3Ph), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LI3Ph_m_Values, phaseValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I3Ph_m_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurr_mTab(point), measurement.Row3Ph)) 'true PMU value
+                        .LI3Ph_m_Values.Add(phaseValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I3Ph_m_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LI3Ph_m_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I3Ph_m_Values.Add(0)
+                        .LI3Ph_m_Values.Add(0)
                     End If
                 Next
             End With
@@ -754,11 +754,11 @@ Partial Module MeasurementRunner
                 For point As Integer = firstIndexA To upperIndex
                     phaseValue = RuntimeSettings.ApiRoot.sngL3ph_aTab(point) * .Multiplier_L
                     If phaseValue <> 0S Then
-                        Holder129.Run(.I3Ph_a_Values, RowValueConverter.Invoke(RuntimeSettings.ApiRoot.sngCurr_aTab(point), measurement.Row3PhAngle), Nothing, Nothing, Holder083.State) 'true PMU value
-                        Holder129.Run(.LI3Ph_a_Values, phaseValue, Nothing, Nothing, Holder083.State) 'True fehlerwert
+                        .I3Ph_a_Values.Add(Math.Round(RuntimeSettings.ApiRoot.sngCurr_aTab(point), measurement.Row3PhAngle)) 'true PMU value
+                        .LI3Ph_a_Values.Add(phaseValue) 'True fehlerwert
                     Else
-                        Holder129.Run(.I3Ph_a_Values, 0, Nothing, Nothing, Holder083.State)
-                        Holder129.Run(.LI3Ph_a_Values, 0, Nothing, Nothing, Holder083.State)
+                        .I3Ph_a_Values.Add(0)
+                        .LI3Ph_a_Values.Add(0)
                     End If
                 Next
             End With
@@ -768,7 +768,7 @@ Partial Module MeasurementRunner
 #Region " W: direct output without filtering "
             measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
             ' Must follow the I_a loop, since it reads I3Ph_a_Values.
-            PulseDurationUpdater.Run(RuntimeSettings.ApiRoot, 6, measurement.UsedPulseDuration, Holder023.Run(measurement.I3Ph_a_Values, Holder119.Run(measurement.I3Ph_a_Values)))
+            RuntimeSettings.ApiRoot.GetInternalValue(6, measurement.UsedPulseDuration, measurement.I3Ph_a_Values(measurement.I3Ph_a_Values.Count))
 
 #End Region
 
@@ -796,18 +796,18 @@ Partial Module MeasurementRunner
     Private Function CheckSerialInfo(ByVal serialInfo As String, Optional ByVal quiet As Boolean = False) As Boolean
         Dim infoValid As Boolean = True
 
-        If Holder130.Invoke(TextSlicer.Invoke(serialInfo, 1, 11), ResourceStrings.ReadResourceString(6332), True) <> 0 Then
+        If String.Compare(Mid(serialInfo, 1, 11), ResourceStrings.ReadResourceString(6332), True) <> 0 Then
             ReportSequenceError(ResourceStrings.ReadResourceString(6355))
             infoValid = False
         Else
             Dim previousPort As String
             previousPort = AppGlobals.PortName
-            AppGlobals.SetPortName(TextSlicer.Invoke(serialInfo, 12, 3))
+            AppGlobals.SetPortName(Mid(serialInfo, 12, 3))
             ' All three comparisons are evaluated (And, not AndAlso). The branch runs only when
             ' the prefix matches none of them.
-            If Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) <> 0 And _
-                        Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) <> 0 And _
-                        Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) <> 0 Then
+            If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) <> 0 And _
+                        String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) <> 0 And _
+                        String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) <> 0 Then
                 'Serial info corrupt
                 AppGlobals.SetPortName(previousPort)
                 ReportSequenceError(ResourceStrings.ReadResourceString(6386))
@@ -825,15 +825,15 @@ Partial Module MeasurementRunner
     ''' resource 1306 gets 29 to 3000 with nominal 30.
     ''' </summary>
     Private Sub SetWidthLimits()
-        If Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
+        If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
             widthMin = 2.9F
             widthMax = 30S
             widthNominal = 3S
-        ElseIf Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Then
+        ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Then
             widthMin = 2.9F
             widthMax = 30S
             widthNominal = 3S
-        ElseIf Holder130.Invoke(Holder026.Invoke(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
+        ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
             widthMin = 29S
             widthMax = 3000S
             widthNominal = 30S
@@ -881,9 +881,9 @@ Partial Module MeasurementRunner
 
     Private Sub BeginSerialWait(ByVal waitText As String, ByVal timeout As Integer)
         SerialLink.BeginSerialWait(waitText)
-        PortInputClearer.Run(SerialLink.GetPort())
-        PortOutputClearer.Run(SerialLink.GetPort())
-        PortStateUpdater.Run(SerialLink.GetPort())
+        SerialLink.GetPort().DiscardInBuffer()
+        SerialLink.GetPort().DiscardOutBuffer()
+        SerialLink.GetPort().BaseStream.Flush()
         If timeout <> -1 Then
             SetTimeout(timeout)
         End If
@@ -928,17 +928,17 @@ Partial Module MeasurementRunner
     ''' </summary>
     Private Sub SendCommand(ByVal command As String)
         If SystemHelpers.IsModeOn() Then
-            SerialLink.OpenPort(command, Holder036.Window)
+            SerialLink.OpenPort(command, Form.ActiveForm)
         Else
-            TransferHelper.SendText(command, Holder036.Window)
+            TransferHelper.SendText(command, Form.ActiveForm)
         End If
     End Sub
 
     Private Sub SendByte(ByVal value As Integer)
         If SystemHelpers.IsModeOn() Then
-            SerialLink.SendByte(value, Holder036.Window)
+            SerialLink.SendByte(value, Form.ActiveForm)
         Else
-            TransferHelper.SendByte(value, Holder036.Window)
+            TransferHelper.SendByte(value, Form.ActiveForm)
         End If
     End Sub
 #End Region

@@ -26,7 +26,7 @@ Module SystemHelpers
     End Function
     Friend Function GetAppVersion() As String
 
-        Return Holder052.Invoke(InfoProxy.Run(Holder062.Run(My.Application)), ResourceStrings.ReadResourceString(362))
+        Return My.Application.Info.Version.ToString() & ResourceStrings.ReadResourceString(362)
 
     End Function
 
@@ -67,11 +67,11 @@ Module SystemHelpers
     Friend Function ShowMessage(ByVal message As String, Optional ByVal title As String = "", Optional ByVal style As MsgBoxStyle = MsgBoxStyle.OkOnly) As MsgBoxResult
         If RuntimeSettings.IsReady Then
             If title = "" Then
-                title = Holder144.Run(Holder062.Run(My.Application))
+                title = My.Application.Info.Title
             End If
             ' Failures here are ignored so the message box still appears.
             Try
-                Holder145.Invoke(ValueProxy.Run(Holder138.Invoke()))
+                AppActivate(Process.GetCurrentProcess().Id)
             Catch ex As Exception
             End Try
 

@@ -266,11 +266,11 @@ Namespace App.[Shared]
 		Friend Sub ReceiveSimple(ByRef message As String, ByVal source As String, Optional ByVal quiet As Boolean = False)
 
 			' The byte count is discarded. Failures surface only through SendToTarget.
-			ReceiveTimedLoop(message, source, Holder083.State)
+			ReceiveTimedLoop(message, source)
 		End Sub
 		Friend Sub ReceiveQuiet(ByRef message As String, ByVal source As String, Optional ByVal quiet As Boolean = False)
 
-			Dim rc As Integer = ReceiveTimedLoop(message, source, Holder083.State)
+			Dim rc As Integer = ReceiveTimedLoop(message, source)
 		End Sub
 
 		''=============================================================================================================
@@ -284,7 +284,7 @@ Namespace App.[Shared]
 		''=============================================================================================================
 		Friend Sub SendByte(ByVal value As Byte, Optional ByVal frm As Form = Nothing)
 
-			SendText(CStr(Chr(value)), Holder036.Window)
+			SendText(Chr(value), Form.ActiveForm)
 		End Sub
 
 	End Module

@@ -20,42 +20,38 @@ Friend Function GetPort() As SerialPort
 End Function
 
 Friend Sub ConfigurePort()
-  LibSerialPortOpen(GetPort(), True)
-  PowerDN(GetPort(), True)
-  LibSerialPortBaudRateSet(GetPort(), 115200)
-  PortTimeOutSet(GetPort(), 3000)
-  Dim CrcCheckNum As Integer = GetCrcCheckBit(GetPort())
-  PortNumChange(GetPort(), ResourceStrings.ReadResourceString(8146))
+  GetPort().Open()
+  GetPort().DtrEnable = True
+  GetPort().BaudRate = 115200
+  GetPort().ReadTimeout = 3000
+  GetPort().NewLine = ResourceStrings.ReadResourceString(8146)
 End Sub
 
 Friend Sub WriteText(NewNum As String)
-  PortNumChange(GetPort(), NewNum)
+  GetPort().NewLine = NewNum
 End Sub
 
 Friend Function ReadLine() As String
-    ReadLine = PortReadLine(GetPort())
+    ReadLine = GetPort().NewLine
 End Function
 
 Friend Sub SetTimeout(intRseponTime As Integer)
-    PortTimeOutSet(GetPort(), intRseponTime)
+    GetPort().ReadTimeout = intRseponTime
 End Sub
 
 Friend Sub SetParameter(intEchoTime As Integer)
-    PortEchoTimeChange(GetPort(), intEchoTime)
+    GetPort().WriteTimeout = intEchoTime
 End Sub
 
 Friend Sub OpenPort(Newnum As String, Optional frm As Form = Nothing)
-    Dim PortNumOld As String
-    Dim Reply As MsgBoxResult
-    PortNumOld = PortNum(GetPort())
-    PortName_BeforeOpenCom(GetPort())
+    GetPort().Close()
 
-    PortOpenProcess(GetPort())
+    GetPort().Open()
     ' Both checks only warn, and the command is sent whatever the user answers.
-    If GetCrcCheckBit(GetPort()) <> 0 Then SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8228), "", MsgBoxStyle.OkOnly)
-    If GetInputSize(GetPort()) <> 0 Then Reply = SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8301), "", MsgBoxStyle.OkOnly)
+    If GetPort().Parity <> 0 Then SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8228), "", MsgBoxStyle.OkOnly)
+    If GetPort().BytesToRead <> 0 Then SystemHelpers.ShowMessage(ResourceStrings.ReadResourceString(8301), "", MsgBoxStyle.OkOnly)
 
-    LibSendCommand(GetPort(), Newnum)
+    GetPort().Write(Newnum)
 
 End Sub
 
@@ -71,29 +67,29 @@ Friend Sub ReceiveFile(ByRef strRecive As String, strSendCommand As String, Opti
     Dim iInputSize As Integer
     If strSendCommand <> "" Then RuntimeSettings.NoOperation(strSendCommand)
 
-    PurgeInPutput()
+    GetPort().DiscardInBuffer()
 
 
     intStrSendLenth = Len(strRecive)
     ' The array runs from 0 to the length and is filled from index 1, so slot 0 is never read.
     ReDim iByteReadToNum(intStrSendLenth)
     strRecive = ""
-    iInputSize = GetInputSize(GetPort())
+    iInputSize = GetPort().BytesToRead
     ' Waits at most 10 polls of 10 each, then reads anyway and leaves any shortfall to the port's
     ' own timeout.
     For i = 1 To 10
       If iInputSize = intStrSendLenth Then Exit For
       Thread.Sleep(10)
-      iInputSize = GetInputSize(GetPort())
+      iInputSize = GetPort().BytesToRead
     Next i
 
     Try
-        Dim lStart As Integer = PortReadToBuffFromCount(GetPort(), iByteReadToNum, 1, intStrSendLenth)
+        GetPort().Read(iByteReadToNum, 1, intStrSendLenth)
         For i = 1 To intStrSendLenth
             strRecive = strRecive & Chr(iByteReadToNum(i))
         Next i
     Catch ex As TimeoutException
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         ' With ReplyIfFail set, a timeout is not reported, but any other error still is.
         If ReplyIfFail = False Then
             RuntimeSettings.SendToTarget(PortName, False)
@@ -101,7 +97,7 @@ Friend Sub ReceiveFile(ByRef strRecive As String, strSendCommand As String, Opti
             blnResult = False
         End If
     Catch ex1 As Exception
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         RuntimeSettings.SendToTarget(PortName, False)
         strErrMsg = strSendCommand & ResourceStrings.ReadResourceString(365) & ex1.Message
         blnResult = False
@@ -125,18 +121,18 @@ Friend Function ReceiveFileWithProgress(ByRef strRecive As String, strSendComman
 
     If strSendCommand <> "" Then RuntimeSettings.NoOperation(strSendCommand)
 
-    PurgeInPutput()
+    GetPort().DiscardInBuffer()
 
     intStrSendLenth = Len(strRecive)
     Dim iByteReadToNum(intStrSendLenth) As Byte
     strRecive = ""
-    iInputSize = GetInputSize(GetPort())
+    iInputSize = GetPort().BytesToRead
     Dim iCountWait As Integer = 0
     For i = 1 To MaxAttempts
         If iInputSize = intStrSendLenth Then Exit For
         Thread.Sleep(10)
         iCountWait = iCountWait + 10
-        iInputSize = GetInputSize(GetPort())
+        iInputSize = GetPort().BytesToRead
     Next i
 
 
@@ -149,18 +145,17 @@ Friend Function ReceiveFileWithProgress(ByRef strRecive As String, strSendComman
     End If
 
     Try
-        Dim lStart As Integer
-        lStart = PortReadToBuffFromCount(GetPort(), iByteReadToNum, 1, intStrSendLenth)
+        GetPort().Read(iByteReadToNum, 1, intStrSendLenth)
         For i = 1 To intStrSendLenth
             strRecive = strRecive & Chr(iByteReadToNum(i))
         Next i
     Catch ex As TimeoutException
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         RuntimeSettings.SendToTarget(PortName, False)
         strErrMsg = strSendCommand & ResourceStrings.ReadResourceString(365) & ex.Message
         blnResult = False
     Catch ex1 As Exception
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         RuntimeSettings.SendToTarget(PortName, False)
         strErrMsg = strSendCommand & ResourceStrings.ReadResourceString(365) & ex1.Message
         blnResult = False
@@ -184,15 +179,15 @@ Friend Sub ReceiveBinaryFile(ByRef strRecive As String, strSendCommand As String
     Dim iInputSize As Integer
 
     If strSendCommand <> "" Then RuntimeSettings.NoOperation(strSendCommand)
-    PurgeInPutput()
+    GetPort().DiscardInBuffer()
 
     intStrSendLenth = Len(strRecive)
     strRecive = ""
-    iInputSize = GetInputSize(GetPort())
+    iInputSize = GetPort().BytesToRead
     For i = 1 To 10
         If iInputSize = intStrSendLenth Then Exit For
         Thread.Sleep(10)
-        iInputSize = GetInputSize(GetPort())
+        iInputSize = GetPort().BytesToRead
     Next i
 
     PortName = ""
@@ -200,18 +195,18 @@ Friend Sub ReceiveBinaryFile(ByRef strRecive As String, strSendCommand As String
         ' Bytes are appended one at a time, so a failure keeps the bytes already read in
         ' strRecive.
         For i = 1 To intStrSendLenth
-            bytRead = CByte(PortReadByte(GetPort()))
+            bytRead = CByte(GetPort().ReadByte())
             strRecive = strRecive & Chr(bytRead)
         Next i
     Catch ex As TimeoutException
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         If ReplyIfFail = False Then
             RuntimeSettings.SendToTarget(PortName, False)
             strErrMsg = strSendCommand & ResourceStrings.ReadResourceString(365) & ex.Message
             blnResult = False
         End If
     Catch ex1 As Exception
-        PortName = PortNum(GetPort())
+        PortName = GetPort().PortName
         RuntimeSettings.SendToTarget(PortName, False)
         strErrMsg = strSendCommand & ResourceStrings.ReadResourceString(365) & ex1.Message
         blnResult = False
@@ -225,7 +220,7 @@ End Sub
 
 Friend Sub SendByte(bytCommand As Byte, Optional frm As Form = Nothing)
     ' Chr maps bytes above 127 through the current code page.
-    LibSendCommand(GetPort(), Chr(bytCommand))
+    GetPort().Write(Chr(bytCommand))
 End Sub
 
 ''' <summary>

@@ -271,7 +271,7 @@ Public Class Root
 
             Case 4
                 lTemp = CSng(pValue)
-                lResult = MeasurementRunner.TryMeasureWidth(lTemp)
+                lResult = MeasurementRunner.TryMeasureResistance(lTemp)
                 pValue = lTemp
 
             ' Six slots, 0 to 5, are written, so pValue needs at least six elements.

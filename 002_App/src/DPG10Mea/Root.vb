@@ -32,10 +32,10 @@ Public Partial Class Root
     Private lngDiv0_neu As Integer
     Private lngDiv1_neu As Integer
     ''' <summary>
-    ''' Multiplies the current, and the product is subtracted from the voltage before integrating
-    ''' and differentiating.
+    ''' The resistance: its product with the current is subtracted from the voltage before
+    ''' integrating and differentiating.
     ''' </summary>
-    Public WidthFactor As Single
+    Public sngWid As Single
     Private sngDiff_neu(4100) As Single
     Private sngB_neu(4100) As Single
     Private sngWi_neu(4100) As Single
@@ -83,7 +83,7 @@ Public Partial Class Root
 
 
     Public Sub ClearFuerMessung()
-        ' This also zeroes sngMaxVolt, sngMaxCurr and WidthFactor, so they must be set again
+        ' This also zeroes sngMaxVolt, sngMaxCurr and sngWid, so they must be set again
         ' before the next run. lngStartPos and the three-phase tables are not cleared here.
         sngI_Faktor = 0
         sngU_Faktor = 0
@@ -97,7 +97,7 @@ Public Partial Class Root
         lngUdtMultiplikator = 0
         sngMaxVolt = 0
         sngMaxCurr = 0
-        WidthFactor = 0
+        sngWid = 0
 
         Array.Clear(sngDiff_neu, 0, sngDiff_neu.GetLength(0))
         Array.Clear(sngB_neu, 0, sngB_neu.GetLength(0))
@@ -562,10 +562,10 @@ Public Partial Class Root
         'I_diff berechnen
         For ICount = lngDiv0_neu To lngDiv1_neu
             ' Where di/dt is 0, Single division gives infinity or NaN, not an exception.
-            sngDiff_neu(ICount) = (sngU_norm(ICount) - WidthFactor * sngI_neu(ICount)) / sngDi_dt_diff(ICount)
+            sngDiff_neu(ICount) = (sngU_norm(ICount) - sngWid * sngI_neu(ICount)) / sngDi_dt_diff(ICount)
 
                 'maximal erlaubter Spannungsanteil über den Widerstand: 50%
-            If WidthFactor * sngI_neu(ICount - 2) > 0.5F * sngU_norm(ICount - 2) And WidthFactor * sngI_neu(ICount - 1) > 0.5F * sngU_norm(ICount - 1) And WidthFactor * sngI_neu(ICount) > 0.5F * sngU_norm(ICount) Then
+            If sngWid * sngI_neu(ICount - 2) > 0.5F * sngU_norm(ICount - 2) And sngWid * sngI_neu(ICount - 1) > 0.5F * sngU_norm(ICount - 1) And sngWid * sngI_neu(ICount) > 0.5F * sngU_norm(ICount) Then
                 Dialogs.ShowMessageBox(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.Exclamation)
                 Return False
             End If
@@ -582,10 +582,10 @@ Public Partial Class Root
 
         ' Integral über den Eisenweg (Wi_neu)
         For ICount = lngStartPos To lngI0_neu - 1
-            sngWi_neu(ICount) = sngWi_neu(ICount - 1) + (sngUdt_roh(ICount) - WidthFactor * sngI_roh(ICount)) * lngTimeFaktor * 0.000000001F
+            sngWi_neu(ICount) = sngWi_neu(ICount - 1) + (sngUdt_roh(ICount) - sngWid * sngI_roh(ICount)) * lngTimeFaktor * 0.000000001F
         Next ICount
         For ICount = lngI0_neu To lngI1_neu
-            sngWi_neu(ICount) = sngWi_neu(ICount - 1) + (sngU_norm(ICount) - WidthFactor * sngI_neu(ICount)) * lngTimeFaktor * 0.000000001F
+            sngWi_neu(ICount) = sngWi_neu(ICount - 1) + (sngU_norm(ICount) - sngWid * sngI_neu(ICount)) * lngTimeFaktor * 0.000000001F
         Next
 
         'mue_r bestimmen

@@ -10,10 +10,10 @@ Partial Module MeasurementRunner
 
 #Region " Constants/Private variables "
     ''' <summary>
-    ''' Filled only by SetWidthLimits. Until it runs all three are 0, so TryMeasureWidth rejects any
-    ''' width above 0 and manual entry accepts only 0.
+    ''' Filled only by SetResistanceLimits. Until it runs all three are 0, so TryMeasureResistance
+    ''' rejects any resistance above 0 and manual entry accepts only 0.
     ''' </summary>
-    Private widthNominal, widthMin, widthMax As Single
+    Private resistanceNominal, resistanceMin, resistanceMax As Single
     Friend StatusText As String
     Friend SamplesPerStep As Integer
     Friend ZeroOffset As Integer
@@ -168,7 +168,7 @@ Partial Module MeasurementRunner
         If useDefault = True Then
             command = ResourceStrings.ReadResourceString(1527)
         Else
-            ' The same PortName prefix check gives the 29 to 3000 width range in SetWidthLimits.
+            ' The same PortName prefix check gives the 29 to 3000 resistance range in SetResistanceLimits.
             ' currentSetting is a Long, so no fraction reaches the command.
             currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 10, RuntimeSettings.ApiRoot.sngMaxCurr))
             command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
@@ -309,9 +309,9 @@ Partial Module MeasurementRunner
     End Function
     ''' <summary>
     ''' Each step runs only if the previous one returned True, so the first failure stops all later
-    ''' commands. Every step reports its own error, and width is written only on success.
+    ''' commands. Every step reports its own error, and resistance is written only on success.
     ''' </summary>
-    Friend Function TryMeasureWidth(ByRef width As Single) As Boolean
+    Friend Function TryMeasureResistance(ByRef resistance As Single) As Boolean
         Dim result As Boolean = False
 
         'L4N, L4.5N, adjust high current source UD, create new test trace Udcs
@@ -320,13 +320,13 @@ Partial Module MeasurementRunner
                 SetTestCurrentLow(True) AndAlso _
                 AdjustUd(True) AndAlso _
                 SetMeasurementType(ResourceStrings.ReadResourceString(471)) Then
-            RuntimeSettings.ApiRoot.WidthFactor = MeasureWidth()
-            ' A width equal to widthMax is accepted. The codes 9998 and 9999 from MeasureWidth
-            ' exceed every widthMax SetWidthLimits sets (at most 3000), so they fail here. WidthFactor
-            ' keeps the value even when it is rejected.
-            If Not (RuntimeSettings.ApiRoot.WidthFactor > widthMax) Then
+            RuntimeSettings.ApiRoot.sngWid = MeasureResistance()
+            ' A resistance equal to resistanceMax is accepted. The codes 9998 and 9999 from
+            ' MeasureResistance exceed every resistanceMax SetResistanceLimits sets (at most 3000), so
+            ' they fail here. sngWid keeps the value even when it is rejected.
+            If Not (RuntimeSettings.ApiRoot.sngWid > resistanceMax) Then
                 result = True
-                width = RuntimeSettings.ApiRoot.WidthFactor
+                resistance = RuntimeSettings.ApiRoot.sngWid
             End If
         End If
 
@@ -339,11 +339,11 @@ Partial Module MeasurementRunner
 
 #Region " New Protools "
     ''' <summary>
-    ''' Returns the device width, 9998 when the reply frame fails its checks, or 9999 when the
+    ''' Returns the device's resistance, 9998 when the reply frame fails its checks, or 9999 when the
     ''' operator declines or cancels or the system is not ready. Callers can tell these codes from
-    ''' real widths only by range.
+    ''' real resistances only by range.
     ''' </summary>
-    Private Function MeasureWidth() As Single
+    Private Function MeasureResistance() As Single
         Application.DoEvents()
         Threading.Thread.Sleep(10)
         Dim doneText As String
@@ -355,8 +355,8 @@ Partial Module MeasurementRunner
         Dim result As Single
 
         doneText = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(2040))
-        confirmPrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2079), CStr(widthNominal))
-        rangePrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2879), CStr(widthMin), CStr(widthMax))
+        confirmPrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2079), CStr(resistanceNominal))
+        rangePrompt = RuntimeSettings.FormatText(ResourceStrings.ReadResourceString(2879), CStr(resistanceMin), CStr(resistanceMax))
         confirmTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3047))
         inputTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3096))
 
@@ -394,7 +394,7 @@ Partial Module MeasurementRunner
                 If MsgBox(confirmPrompt, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, confirmTitle) = MsgBoxResult.No Then
                     result = 9999S
                 Else
-                    ' Repeats until the entry is numeric and within widthMin to widthMax, both
+                    ' Repeats until the entry is numeric and within resistanceMin to resistanceMax, both
                     ' ends included. An empty entry ends with 9999; non-numeric text asks again.
                     Do
                         response = InputBox(rangePrompt, inputTitle, "", -1, -1)
@@ -404,7 +404,7 @@ Partial Module MeasurementRunner
                         End If
                         If IsNumeric(response) Then
                             result = CSng(response)
-                            If Not (result > widthMax Or result < widthMin) Then
+                            If Not (result > resistanceMax Or result < resistanceMin) Then
                                 Exit Do
                             End If
                         End If
@@ -593,7 +593,7 @@ Partial Module MeasurementRunner
 #End Region
 
 #Region " W: direct output without filtering "
-            measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
+            measurement.Resistance = RuntimeSettings.ApiRoot.sngWid
             ' Must stay after the Iw block, since it reads I_inc_Values filled there.
             RuntimeSettings.ApiRoot.GetInternalValue(6, measurement.UsedPulseDuration, measurement.I_inc_Values(measurement.I_inc_Values.Count))
 
@@ -766,7 +766,7 @@ Partial Module MeasurementRunner
 #End Region
 
 #Region " W: direct output without filtering "
-            measurement.Resistance = RuntimeSettings.ApiRoot.WidthFactor
+            measurement.Resistance = RuntimeSettings.ApiRoot.sngWid
             ' Must follow the I_a loop, since it reads I3Ph_a_Values.
             RuntimeSettings.ApiRoot.GetInternalValue(6, measurement.UsedPulseDuration, measurement.I3Ph_a_Values(measurement.I3Ph_a_Values.Count))
 
@@ -790,8 +790,8 @@ Partial Module MeasurementRunner
 
     ''' <summary>
     ''' Checks the header in slice (1, 11) and takes the port name from slice (12, 3). The info is
-    ''' accepted only when the port prefix is one of three known values, and width limits are set
-    ''' only then.
+    ''' accepted only when the port prefix is one of three known values, and resistance limits are
+    ''' set only then.
     ''' </summary>
     Private Function CheckSerialInfo(ByVal serialInfo As String, Optional ByVal quiet As Boolean = False) As Boolean
         Dim infoValid As Boolean = True
@@ -813,7 +813,7 @@ Partial Module MeasurementRunner
                 ReportSequenceError(ResourceStrings.ReadResourceString(6386))
                 infoValid = False
             Else
-                SetWidthLimits()
+                SetResistanceLimits()
             End If
         End If
 
@@ -824,23 +824,23 @@ Partial Module MeasurementRunner
     ''' The first two prefixes and an unknown one get 2.9 to 30 with nominal 3. The prefix from
     ''' resource 1306 gets 29 to 3000 with nominal 30.
     ''' </summary>
-    Private Sub SetWidthLimits()
+    Private Sub SetResistanceLimits()
         If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
-            widthMin = 2.9F
-            widthMax = 30S
-            widthNominal = 3S
+            resistanceMin = 2.9F
+            resistanceMax = 30S
+            resistanceNominal = 3S
         ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Then
-            widthMin = 2.9F
-            widthMax = 30S
-            widthNominal = 3S
+            resistanceMin = 2.9F
+            resistanceMax = 30S
+            resistanceNominal = 3S
         ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
-            widthMin = 29S
-            widthMax = 3000S
-            widthNominal = 30S
+            resistanceMin = 29S
+            resistanceMax = 3000S
+            resistanceNominal = 30S
         Else 'Serial info corrupt
-            widthMin = 2.9F
-            widthMax = 30S
-            widthNominal = 3S
+            resistanceMin = 2.9F
+            resistanceMax = 30S
+            resistanceNominal = 3S
         End If
     End Sub
 

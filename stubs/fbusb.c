@@ -57,7 +57,7 @@ int FB_USB_Recv(void *handle, uint8_t *buffer, uint32_t count, uint32_t *bytes_r
     return FB_DEVICE_NOT_FOUND;
 }
 
-/* GetDeviceState and DLLReadFromBoard: the pins as they stand. */
+/* ReadPins and DLLReadFromBoard: the pins as they stand. */
 int FB_ReadPins(void *handle, uint8_t *state)
 {
     (void)handle;
@@ -65,7 +65,7 @@ int FB_ReadPins(void *handle, uint8_t *state)
     return FB_OK;
 }
 
-/* Send and DLLWriteToBoard: the bits in mask take the given value's bits. */
+/* WritePins and DLLWriteToBoard: the bits in mask take the given value's bits. */
 int FB_WritePins(void *handle, int32_t mask, int32_t value)
 {
     uint8_t *state = board_pins();

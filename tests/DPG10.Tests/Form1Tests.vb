@@ -6,7 +6,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub TheLabelsShowBitsZeroToThreeAndClosingWithoutOkReturnsFalse()
         Dim handle As IntPtr
-        Assert.Equal(0, NativeDialog.FB_Open(handle))
+        Assert.Equal(0, BoardDriver.FB_Open(handle))
         Funct.DLLWriteToBoard(handle, &HFF, &H35)
         Dim shown As String() = Nothing
         Dim form As New Form1
@@ -18,7 +18,7 @@ Public Class Form1Tests
         Assert.False(form.RunForm(handle))
 
         Assert.Equal({"1", "0", "1", "0"}, shown)
-        NativeDialog.FB_Close(handle)
+        BoardDriver.FB_Close(handle)
     End Sub
 
 End Class

@@ -1,7 +1,7 @@
 Namespace DPG10Lib
 ''' <summary>
 ''' The board calls of the LED control, through the same driver entry points as
-''' App.Shared.NativeDialog.
+''' App.Shared.BoardDriver.
 ''' </summary>
 Friend Module Funct
 

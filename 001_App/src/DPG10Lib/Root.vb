@@ -355,7 +355,7 @@ Public Class Root
                 ' When the mode is not off, the device is not touched and the result is False.
                 If SystemHelpers.IsModeOff() Then
                     TransferHelper.AcquireHandle()
-                    NativeDialog.GetDeviceState(TransferHelper.GetNativeHandle(), lBytein)
+                    BoardDriver.ReadPins(TransferHelper.GetNativeHandle(), lBytein)
 
                     ' Busy= Bit2 und 3 gesetzt
                     lMask = 12

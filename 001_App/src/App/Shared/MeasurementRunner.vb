@@ -780,11 +780,11 @@ Partial Module MeasurementRunner
 #End Region
 
 #Region " Temperary procedures "
-    Private Sub DisableNativeWindow()
-        Dim result As Integer = NativeDialog.Send(TransferHelper.GetNativeHandle(), 1, 0)
+    Private Sub SwitchLed0Off()
+        BoardDriver.WritePins(TransferHelper.GetNativeHandle(), 1, 0)
     End Sub
-    Private Sub EnableNativeWindow()
-        Dim result As Integer = NativeDialog.Send(TransferHelper.GetNativeHandle(), 1, 1)
+    Private Sub SwitchLed0On()
+        BoardDriver.WritePins(TransferHelper.GetNativeHandle(), 1, 1)
     End Sub
 #End Region
 

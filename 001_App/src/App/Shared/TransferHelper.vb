@@ -18,7 +18,7 @@ Namespace App.[Shared]
 		''' driver reports success.
 		''' </summary>
 		Friend Function AcquireHandle() As Boolean
-			Return NativeDialog.FB_Open(m_hSend) = 0
+			Return BoardDriver.FB_Open(m_hSend) = 0
 		End Function
 
 		''===================================================================================================================================================
@@ -35,7 +35,7 @@ Namespace App.[Shared]
 			Static callCount As Integer = 0
 			callCount += 1
 
-			Dim status As Integer = NativeDialog.FB_Close(m_hSend)
+			BoardDriver.FB_Close(m_hSend)
 			' The handle is zeroed whatever FB_Close returns, so every later call here uses a zero
 			' handle.
 			m_hSend = New IntPtr(0)
@@ -73,7 +73,7 @@ Namespace App.[Shared]
 			Dim status As Integer
 			Dim ulTxBytes As UInteger
 			Dim pHandle As IntPtr
-			status = NativeDialog.FB_USB_Send(m_hSend, pList, CUInt(Len(message)), ulTxBytes, pHandle)
+			status = BoardDriver.FB_USB_Send(m_hSend, pList, CUInt(Len(message)), ulTxBytes, pHandle)
 
 			System.Threading.Thread.Sleep(10)
 
@@ -123,7 +123,7 @@ Namespace App.[Shared]
 			swTimer.Start()
 
 			Do
-				status = NativeDialog.FB_GetStatus(m_hSend, ulRxBytes, sJunk)
+				status = BoardDriver.FB_GetStatus(m_hSend, ulRxBytes, sJunk)
 				' Only an exact byte count ends the wait successfully. More bytes than expected
 				' keep it polling until the limit, and then USB_SEND_TIMEOUT3 is reported.
 				If Not (status = 0 And ulRxBytes <> Len(message)) Then Exit Do
@@ -150,7 +150,7 @@ Namespace App.[Shared]
 				swTimer.Reset()
 				swTimer.Start()
 
-				status = NativeDialog.FB_USB_Recv(m_hSend, pResponse, ulRxBytes, ulBytesRead, pHandle)
+				status = BoardDriver.FB_USB_Recv(m_hSend, pResponse, ulRxBytes, ulBytesRead, pHandle)
 
 				swTimer.Stop()
 				s = s & " read took " & CStr(swTimer.ElapsedMilliseconds) & " ms to receive."
@@ -212,7 +212,7 @@ Namespace App.[Shared]
 			swTimer.Start()
 
 			Do
-				status = NativeDialog.FB_GetStatus(m_hSend, ulRxBytes, sJunk)
+				status = BoardDriver.FB_GetStatus(m_hSend, ulRxBytes, sJunk)
 				' Unlike ReceiveTimed, reaching or passing the expected count ends the wait, and
 				' every pending byte is read, so message can come back longer than it went in.
 				If Not (status = 0 And ulRxBytes < Len(message)) Then Exit Do
@@ -237,7 +237,7 @@ Namespace App.[Shared]
 				swTimer.Reset()
 				swTimer.Start()
 
-				status = NativeDialog.FB_USB_Recv(m_hSend, pResponse, ulRxBytes, ulBytesRead, pHandle)
+				status = BoardDriver.FB_USB_Recv(m_hSend, pResponse, ulRxBytes, ulBytesRead, pHandle)
 
 				swTimer.Stop()
 

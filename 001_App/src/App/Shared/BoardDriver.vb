@@ -1,9 +1,9 @@
 Namespace App.Shared
 ''' <summary>
-''' The board's USB driver. GetDeviceState and Send reach the same entry points as
+''' The board's USB driver. ReadPins and WritePins reach the same entry points as
 ''' DPG10Lib.Funct's DLLReadFromBoard and DLLWriteToBoard.
 ''' </summary>
-Friend Module NativeDialog
+Friend Module BoardDriver
 
     Friend Declare Function FB_Open Lib "fbusb.dll" (ByRef handle As IntPtr) As Integer
 
@@ -15,9 +15,9 @@ Friend Module NativeDialog
 
     Friend Declare Function FB_USB_Recv Lib "fbusb.dll" (ByVal handle As IntPtr, ByVal buffer() As Byte, ByVal count As UInteger, ByRef bytesRead As UInteger, ByVal overlapped As IntPtr) As Integer
 
-    Friend Declare Function GetDeviceState Lib "fbusb.dll" Alias "FB_ReadPins" (ByVal handle As IntPtr, ByRef pins As Byte) As Integer
+    Friend Declare Function ReadPins Lib "fbusb.dll" Alias "FB_ReadPins" (ByVal handle As IntPtr, ByRef pins As Byte) As Integer
 
-    Friend Declare Function Send Lib "fbusb.dll" Alias "FB_WritePins" (ByVal handle As IntPtr, ByVal mask As Integer, ByVal value As Integer) As Integer
+    Friend Declare Function WritePins Lib "fbusb.dll" Alias "FB_WritePins" (ByVal handle As IntPtr, ByVal mask As Integer, ByVal value As Integer) As Integer
 
 End Module
 End Namespace

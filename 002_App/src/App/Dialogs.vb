@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic.CompilerServices
 Namespace App
 Module Dialogs
 
-    Friend Message As String
+    Friend Language As String
     Friend Target As Object
     Friend IsInteractive As Boolean
     Private messageList As New Collection

@@ -134,7 +134,7 @@ NextTranslatedLine:
         Dim result As String
 
         If translations.Contains(messageKey) Then
-            If Dialogs.Message = LiteralTable.GetText(241) Then
+            If Dialogs.Language = LiteralTable.GetText(241) Then
                 result = messageKey
             Else
                 result = CStr(translations(messageKey))
@@ -152,7 +152,7 @@ NextTranslatedLine:
             End If
 
         ElseIf originals.Contains(messageKey) Then
-            If Dialogs.Message = LiteralTable.GetText(185) Then
+            If Dialogs.Language = LiteralTable.GetText(185) Then
                 result = messageKey
             Else
                 result = CStr(originals(messageKey))

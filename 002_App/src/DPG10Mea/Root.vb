@@ -74,9 +74,9 @@ Public Partial Class Root
         Dialogs.Target = pMsgDest
         PageLoader.ImportPages("")
         If pSprache = "" Then
-            Dialogs.Message = pSprache
+            Dialogs.Language = pSprache
         Else
-            Dialogs.Message = ""
+            Dialogs.Language = ""
         End If
         Dialogs.IsInteractive = pUseModalDialogs
     End Sub
@@ -785,7 +785,7 @@ Public Partial Class Root
                 GetInternalValue = True
                 pValue = PageLoader.LookupMessage(CStr(pParam1))
             Case 16
-                pValue = Dialogs.Message
+                pValue = Dialogs.Language
         End Select
     End Function
     Public Function SetInternalValue(ByVal pNr As Integer, ByRef pValue As Object) As Boolean
@@ -793,7 +793,7 @@ Public Partial Class Root
         Select Case pNr
 
             Case 16
-                Dialogs.Message = CStr(pValue)
+                Dialogs.Language = CStr(pValue)
             Case 17
                 Dialogs.Target = pValue
         End Select

@@ -24,17 +24,17 @@ Public Class DeviceRulesTests
         Dim minimum As Single = -1
 
         AppGlobals.PortName = ""
-        Assert.False(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.False(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(-1, maximum)
         Assert.Equal(-1.0F, minimum)
 
         AppGlobals.PortName = "2AB"
-        Assert.True(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.True(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(1500, maximum)
         Assert.Equal(1.0F, minimum)
 
         AppGlobals.PortName = "3AB"
-        Assert.True(RuntimeSettings.TryApplySpeedPreset(maximum, minimum))
+        Assert.True(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(100, maximum)
         Assert.Equal(0.1F, minimum)
     End Sub

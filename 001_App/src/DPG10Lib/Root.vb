@@ -15,7 +15,7 @@ Public Class Root
 
         ' Vars holen, um spaeter als Parameter uebergeben zu koennen
         RuntimeSettings.ScriptTarget = pMsgDest
-        RuntimeSettings.IsReady = pUseModalDialogs
+        RuntimeSettings.IsInteractive = pUseModalDialogs
 
         ' Sub die sich um die Messung zu kuemmern hat, erstellen
         RuntimeSettings.ApiRoot = New DPG10Mea.Root(RuntimeSettings.ScriptTarget, pLanguage, pUseModalDialogs)
@@ -62,7 +62,7 @@ Public Class Root
         If AppGlobals.PortName <> "" Then
             ' This fills both borders. If it fails, the method returns False without showing a
             ' message.
-            If Not RuntimeSettings.TryApplySpeedPreset(lCatchBordersMaxCurrent, lCatchBordersMinCurrent) Then Return False
+            If Not RuntimeSettings.TryGetCurrentBorders(lCatchBordersMaxCurrent, lCatchBordersMinCurrent) Then Return False
         Else
             lMsg = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(7310))
             If lMsg IsNot Nothing Then ShowMessage(lMsg)

@@ -340,7 +340,7 @@ Partial Module MeasurementRunner
 #Region " New Protools "
     ''' <summary>
     ''' Returns the device's resistance, 9998 when the reply frame fails its checks, or 9999 when the
-    ''' operator declines or cancels or the system is not ready. Callers can tell these codes from
+    ''' operator declines or cancels or no dialog may be shown. Callers can tell these codes from
     ''' real resistances only by range.
     ''' </summary>
     Private Function MeasureResistance() As Single
@@ -390,7 +390,7 @@ Partial Module MeasurementRunner
             result = 9998S
         ElseIf String.Compare(Mid(response, 13, 4), ResourceStrings.ReadResourceString(3229), True) = 0 Then
             'Handbedienung
-            If RuntimeSettings.IsReady = True Then
+            If RuntimeSettings.IsInteractive = True Then
                 If MsgBox(confirmPrompt, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, confirmTitle) = MsgBoxResult.No Then
                     result = 9999S
                 Else
@@ -928,7 +928,7 @@ Partial Module MeasurementRunner
     ''' </summary>
     Private Sub SendCommand(ByVal command As String)
         If SystemHelpers.IsModeOn() Then
-            SerialLink.OpenPort(command, Form.ActiveForm)
+            SerialLink.SendText(command, Form.ActiveForm)
         Else
             TransferHelper.SendText(command, Form.ActiveForm)
         End If

@@ -8,7 +8,7 @@ Namespace App.Shared
 Friend Module RuntimeSettings
 
     Friend ScriptTarget As Object
-    Friend IsReady As Boolean
+    Friend IsInteractive As Boolean
 
     Friend ApiRoot As DPG10Mea.Root
     Friend WindowHandle As IntPtr
@@ -97,31 +97,31 @@ Friend Module RuntimeSettings
 
     End Sub
 
-    Friend Function TryApplySpeedPreset(ByRef Delay As Integer, ByRef Factor As Single) As Boolean
+    Friend Function TryGetCurrentBorders(ByRef MaxCurrent As Integer, ByRef MinCurrent As Single) As Boolean
 
         Dim Applied As Boolean
 
-        ' An empty port name returns False without a message, and Delay and Factor are left
-        ' unchanged.
+        ' An empty port name returns False without a message, and MaxCurrent and MinCurrent are
+        ' left unchanged.
         If AppGlobals.PortName <> "" Then
 
-            ' The first character of the port name selects the preset. Any other character shows a
-            ' message and returns False, and Delay and Factor are left unchanged.
+            ' The first character of the port name selects the borders. Any other character shows a
+            ' message and returns False, and MaxCurrent and MinCurrent are left unchanged.
             Select Case AppGlobals.PortName.Chars(0)
                 Case "1"c
-                    Factor = 1.0F
-                    Delay = 1000
+                    MinCurrent = 1.0F
+                    MaxCurrent = 1000
                     Applied = True
                 Case "2"c
-                    Factor = 1.0F
-                    Delay = 1500
+                    MinCurrent = 1.0F
+                    MaxCurrent = 1500
                     Applied = True
                 Case "3"c
-                    Factor = 0.1F
-                    Delay = 100
+                    MinCurrent = 0.1F
+                    MaxCurrent = 100
                     Applied = True
                 Case Else
-                    Dim Answer As MsgBoxResult = SystemHelpers.ShowMessage(GetText(ResourceStrings.ReadResourceString(736)) & ResourceStrings.ReadResourceString(365) & AppGlobals.PortName, "", MsgBoxStyle.OkOnly)
+                    SystemHelpers.ShowMessage(GetText(ResourceStrings.ReadResourceString(736)) & ResourceStrings.ReadResourceString(365) & AppGlobals.PortName, "", MsgBoxStyle.OkOnly)
             End Select
 
         End If

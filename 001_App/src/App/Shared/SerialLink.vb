@@ -43,7 +43,7 @@ Friend Sub SetParameter(intEchoTime As Integer)
     GetPort().WriteTimeout = intEchoTime
 End Sub
 
-Friend Sub OpenPort(Newnum As String, Optional frm As Form = Nothing)
+Friend Sub SendText(Newnum As String, Optional frm As Form = Nothing)
     GetPort().Close()
 
     GetPort().Open()

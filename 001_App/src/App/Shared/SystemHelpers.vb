@@ -61,11 +61,11 @@ Module SystemHelpers
     End Function
 
     ''' <summary>
-    ''' When not ready, the message is forwarded instead of shown, and Cancel is returned. Callers
-    ''' must not treat that as a user answer.
+    ''' When not interactive, the message is forwarded instead of shown, and Cancel is returned.
+    ''' Callers must not treat that as a user answer.
     ''' </summary>
     Friend Function ShowMessage(ByVal message As String, Optional ByVal title As String = "", Optional ByVal style As MsgBoxStyle = MsgBoxStyle.OkOnly) As MsgBoxResult
-        If RuntimeSettings.IsReady Then
+        If RuntimeSettings.IsInteractive Then
             If title = "" Then
                 title = My.Application.Info.Title
             End If

@@ -40,11 +40,10 @@ Public Class Form1
     End Sub
 
     Public Function RunForm(ByRef pHandle As IntPtr) As Boolean
-        Dim r As Integer
         ' The handle is kept so the button handlers can reach the board while the dialog is open.
         hDLL = pHandle
         'Read out the current state of the Leds
-        r = Funct.DLLReadFromBoard(pHandle, b)
+        Funct.DLLReadFromBoard(pHandle, b)
 
         'Write the state into the new Form
         SetLeds()
@@ -56,12 +55,11 @@ Public Class Form1
     End Function
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        Dim r As Int32
-        r = Funct.DLLWriteToBoard(hDLL, 1, 0)
+        Funct.DLLWriteToBoard(hDLL, 1, 0)
         ' Wait one second before reading the state back.
         Funct.Sleep(1000)
         'Read out the current state of the Leds
-        r = Funct.DLLReadFromBoard(hDLL, b)
+        Funct.DLLReadFromBoard(hDLL, b)
 
         'Write the state into the new Form
         SetLeds()
@@ -69,11 +67,10 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Dim r As Int32
         Funct.DLLWriteToBoard(hDLL, 1, 1)
         Funct.Sleep(1000)
         'Read out the current state of the Leds
-        r = Funct.DLLReadFromBoard(hDLL, b)
+        Funct.DLLReadFromBoard(hDLL, b)
 
         'Write the state into the new Form
         SetLeds()

@@ -412,7 +412,6 @@ Public Class Root
         Dim temptext As String
 
         asm = Reflection.Assembly.GetExecutingAssembly()
-        Name = asm.FullName()
         refAssemblies = asm.GetReferencedAssemblies()
 
         For Each assembl In refAssemblies
@@ -421,8 +420,8 @@ Public Class Root
 
             If Name.StartsWith("DPG10Mea") Then
 
-                Counter = Name.IndexOf(CStr("Version="))
-                Counter = Counter + Len(CStr("Version="))
+                Counter = Name.IndexOf("Version=")
+                Counter = Counter + Len("Version=")
 
                 Do While Char.IsDigit(Name.Chars(Counter)) Or Name.Chars(Counter) = "."
 
@@ -435,7 +434,7 @@ Public Class Root
 
                 ' Parts 0, 1 and 3 of the split text are joined with underscores. Part 2 is left
                 ' out.
-                Return text(0) + CStr("_") + text(1) + CStr("_") + text(3)
+                Return text(0) + "_" + text(1) + "_" + text(3)
             End If
         Next
         Return ""

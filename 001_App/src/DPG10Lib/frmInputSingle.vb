@@ -18,8 +18,7 @@ Namespace DPG10Lib
             Label1.Text = String.Format(Label1.Text, New String() {CStr(pLowerLimit), CStr(pUpperLimit)})
             Label2.Text = String.Format(Label2.Text)
 
-            Dim dr As DialogResult
-            dr = ShowDialog()
+            ShowDialog()
 
             ' mO is set only by the OK click; closing the window any other way returns False and
             ' leaves pResultPar unchanged.

@@ -35,7 +35,7 @@ Module Dialogs
     ''' Discards the answer; use ShowMessageBox when it matters.
     ''' </summary>
     Friend Sub ShowMessage(ByVal prompt As String, Optional ByVal title As String = "", Optional ByVal style As MsgBoxStyle = MsgBoxStyle.OkOnly)
-        Dim result As MsgBoxResult = ShowMessageBox(prompt, title, style)
+        ShowMessageBox(prompt, title, style)
     End Sub
 
 

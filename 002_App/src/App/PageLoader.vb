@@ -142,10 +142,9 @@ NextTranslatedLine:
                 ' Such entries must contain a Chr(1), otherwise parts(1) throws. Only the segment
                 ' after the first Chr(1) is shown.
                 If result.EndsWith(LiteralTable.GetText(256)) = True Then
-                    Dim fullText As String = result
                     Dim separators(0) As Char
                     separators(0) = Chr(1)
-                    Dim parts() As String = fullText.Split(separators)
+                    Dim parts() As String = result.Split(separators)
                     result = parts(1)
 
                 End If
@@ -158,10 +157,9 @@ NextTranslatedLine:
                 result = CStr(originals(messageKey))
 
                 If result.EndsWith(LiteralTable.GetText(256)) = True Then
-                    Dim fullOriginal As String = result
                     Dim originalSeparators(0) As Char
                     originalSeparators(0) = Chr(1)
-                    Dim originalParts() As String = fullOriginal.Split(originalSeparators)
+                    Dim originalParts() As String = result.Split(originalSeparators)
                     result = originalParts(1)
 
                 End If

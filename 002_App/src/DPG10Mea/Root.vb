@@ -430,7 +430,7 @@ Public Partial Class Root
                 lngPosMin = ICount - 1
                 'Falsche U-Messung abfangen
                 If sngUdt_roh(ICount + 4) > sngMaxVolt * 0.25F Then
-                    Dim antwort As MsgBoxResult = Dialogs.ShowMessageBox(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.OkOnly)
+                    Dialogs.ShowMessageBox(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.OkOnly)
                     Return False
                 End If
                 Exit For
@@ -453,7 +453,7 @@ Public Partial Class Root
         ' At least 150 points are required, which also keeps the current window at 7 points or
         ' more.
         If pt_for_int < 150 Then
-            Dim antwort As MsgBoxResult = Dialogs.ShowMessageBox(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.Exclamation)
+            Dialogs.ShowMessageBox(PageLoader.LookupMessage(""), PageLoader.LookupMessage(""), MsgBoxStyle.Exclamation)
             Return False
         End If
 
@@ -680,7 +680,7 @@ Public Partial Class Root
                 If sngCurrFaktor > 1000 Then sngI_Faktor = 20 : Difpunknum = 0
                 Diffpktnum = Difpunknum
             Case Else
-                Dim antwort As MsgBoxResult = Dialogs.ShowMessageBox("", "", MsgBoxStyle.OkOnly)
+                Dialogs.ShowMessageBox("", "", MsgBoxStyle.OkOnly)
         End Select
     End Function
 

@@ -7,7 +7,7 @@ Public Class frmTextWindow
     ''' </summary>
     Friend Sub ShowText(ByVal str As String)
         Txt.Text = str
-        Dim ret As DialogResult = Me.ShowDialog()
+        Me.ShowDialog()
     End Sub
 
 End Class

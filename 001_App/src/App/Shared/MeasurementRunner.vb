@@ -202,7 +202,7 @@ Partial Module MeasurementRunner
         Else
             ' The factor is 1.7 over the low setting. With sngMaxCurr 2 the value is 3.4, or 34 on
             ' the times-ten branch, and the Long cannot keep the .4.
-            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7 * 10, RuntimeSettings.ApiRoot.sngMaxCurr * 1.7))
+            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor * 10, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor))
             command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
@@ -867,7 +867,7 @@ Partial Module MeasurementRunner
         If SystemHelpers.IsModeOn() Then
             BeginSerialWait(waitText, timeout)
         Else
-            Dim acquired As Boolean = TransferHelper.AcquireHandle()
+            TransferHelper.AcquireHandle()
         End If
     End Sub
 

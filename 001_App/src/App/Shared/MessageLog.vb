@@ -109,7 +109,7 @@ Friend Module MessageLog
                 ElseIf Str.StartsWith(ResourceStrings.ReadResourceString(387)) Then
                     TotalCommand = ResourceStrings.ReadResourceString(471)
                 Else
-                    Dim Result As MsgBoxResult = MsgBox(ResourceStrings.ReadResourceString(474) & Str & ResourceStrings.ReadResourceString(465), MsgBoxStyle.OkOnly)
+                    MsgBox(ResourceStrings.ReadResourceString(474) & Str & ResourceStrings.ReadResourceString(465), MsgBoxStyle.OkOnly)
                     AnotherStreamReader.Close()
                     Return
                 End If

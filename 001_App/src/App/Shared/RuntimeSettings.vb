@@ -76,7 +76,7 @@ Friend Module RuntimeSettings
     Friend Function GetText(ByVal TextKey As String) As String
 
         Dim Result As String = Nothing
-        Dim Found As Boolean = ApiRoot.GetInternalValue(7, Result, TextKey)
+        ApiRoot.GetInternalValue(7, Result, TextKey)
         Return Result
 
     End Function

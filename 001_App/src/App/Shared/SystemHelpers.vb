@@ -21,8 +21,7 @@ Module SystemHelpers
 
 
     Friend Function GetState() As TextProvider
-        Dim state As TextProvider = currentState
-        Return state
+        Return currentState
     End Function
     Friend Function GetAppVersion() As String
 

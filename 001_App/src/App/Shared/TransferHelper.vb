@@ -55,9 +55,7 @@ Namespace App.[Shared]
 		Friend Sub SendText(ByVal message As String, Optional ByVal frm As Form = Nothing)
 
 			Dim NumberOfWords As Integer = Len(message)
-			Dim MessageBuffer(NumberOfWords - 1) As Byte
-
-			Dim pList As Byte() = MessageBuffer
+			Dim pList(NumberOfWords - 1) As Byte
 
 			' Copy String into Byte Array
 			Dim i As Integer
@@ -270,7 +268,7 @@ Namespace App.[Shared]
 		End Sub
 		Friend Sub ReceiveQuiet(ByRef message As String, ByVal source As String, Optional ByVal quiet As Boolean = False)
 
-			Dim rc As Integer = ReceiveTimedLoop(message, source)
+			ReceiveTimedLoop(message, source)
 		End Sub
 
 		''=============================================================================================================

@@ -3,37 +3,37 @@ Imports App.Shared
 Public Class DeviceRulesTests
 
     <Fact>
-    Public Sub ThePortNamesFirstCharacterPicksTheScaleRange()
-        AppGlobals.SetPortName("2AB")
+    Public Sub TheDeviceModelsFirstCharacterPicksTheScaleRange()
+        AppGlobals.SetDeviceModel("2AB")
         Assert.Equal({1.0F, 9.0F, 10.0F, 99.0F, 100.0F, 1500.0F}, Limits(AppGlobals.Range))
-        AppGlobals.SetPortName("1AB")
+        AppGlobals.SetDeviceModel("1AB")
         Assert.Equal(999.0F, AppGlobals.Range.MaxLimit)
-        AppGlobals.SetPortName("3AB")
+        AppGlobals.SetDeviceModel("3AB")
         Assert.Equal({0.1F, 0.9F, 1.0F, 9.9F, 10.0F, 99.9F}, Limits(AppGlobals.Range))
 
-        AppGlobals.SetPortName("")
+        AppGlobals.SetDeviceModel("")
         Assert.Equal(99.9F, AppGlobals.Range.MaxLimit)
 
-        AppGlobals.SetPortName("9AB")
+        AppGlobals.SetDeviceModel("9AB")
         Assert.Equal({0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F}, Limits(AppGlobals.Range))
     End Sub
 
     <Fact>
-    Public Sub ThePortNamesFirstCharacterPicksTheCurrentBorders()
+    Public Sub TheDeviceModelsFirstCharacterPicksTheCurrentBorders()
         Dim maximum As Integer = -1
         Dim minimum As Single = -1
 
-        AppGlobals.PortName = ""
+        AppGlobals.DeviceModel = ""
         Assert.False(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(-1, maximum)
         Assert.Equal(-1.0F, minimum)
 
-        AppGlobals.PortName = "2AB"
+        AppGlobals.DeviceModel = "2AB"
         Assert.True(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(1500, maximum)
         Assert.Equal(1.0F, minimum)
 
-        AppGlobals.PortName = "3AB"
+        AppGlobals.DeviceModel = "3AB"
         Assert.True(RuntimeSettings.TryGetCurrentBorders(maximum, minimum))
         Assert.Equal(100, maximum)
         Assert.Equal(0.1F, minimum)

@@ -53,7 +53,7 @@ End Namespace
 
 Namespace App.Shared
 Module AppGlobals
-    Friend PortName As String
+    Friend DeviceModel As String
     Friend SettingsPath As String
     Friend Connection As System.IO.Ports.SerialPort
     Friend ModeSetting As String
@@ -71,30 +71,30 @@ Module AppGlobals
     Friend ProgressGauge As Windows.Forms.ProgressBar
 
     ''' <summary>
-    ''' PortName must be non-empty, because Chars(0) is read directly.
+    ''' DeviceModel must be non-empty, because Chars(0) is read directly.
     ''' </summary>
     Friend Function IsPortSettingOff() As Boolean
-        Return PortName.Chars(0) = ResourceStrings.ReadResourceString(327)
+        Return DeviceModel.Chars(0) = ResourceStrings.ReadResourceString(327)
     End Function
 
     Friend Function IsDebugOff() As Boolean
-        Return PortName.Chars(0) = ResourceStrings.ReadResourceString(333)
+        Return DeviceModel.Chars(0) = ResourceStrings.ReadResourceString(333)
     End Function
 
     Friend Function IsLoggingOff() As Boolean
-        Return PortName.Chars(0) = ResourceStrings.ReadResourceString(336)
+        Return DeviceModel.Chars(0) = ResourceStrings.ReadResourceString(336)
     End Function
 
     ''' <summary>
-    ''' Only the first character of PortName picks the model. '1' and '2' share every limit except
-    ''' MaxLimit (999 vs 1500). '3' uses limits one tenth as large. Any other character sets every
-    ''' limit to zero. An empty PortName leaves targetRange as it was.
+    ''' Only the first character of DeviceModel picks the model. '1' and '2' share every limit
+    ''' except MaxLimit (999 vs 1500). '3' uses limits one tenth as large. Any other character
+    ''' sets every limit to zero. An empty DeviceModel leaves targetRange as it was.
     ''' </summary>
     Friend Sub ApplyScaleRange(ByRef targetRange As ScaleRange)
-        If PortName = "" Then
+        If DeviceModel = "" Then
             Exit Sub
         End If
-        Select Case PortName.Chars(0)
+        Select Case DeviceModel.Chars(0)
             Case "1"c
                 With targetRange
                     .Minimum = 1.0!
@@ -135,11 +135,11 @@ Module AppGlobals
     End Sub
 
     ''' <summary>
-    ''' Range is recomputed on every change, so it always follows the latest port setting except
+    ''' Range is recomputed on every change, so it always follows the latest device model except
     ''' when the new name is empty.
     ''' </summary>
-    Friend Sub SetPortName(ByVal newPortName As String)
-        PortName = newPortName
+    Friend Sub SetDeviceModel(ByVal newDeviceModel As String)
+        DeviceModel = newDeviceModel
         ApplyScaleRange(Range)
     End Sub
 

@@ -20,8 +20,8 @@ Public Class Root
         ' Sub die sich um die Messung zu kuemmern hat, erstellen
         RuntimeSettings.ApiRoot = New DPG10Mea.Root(RuntimeSettings.ScriptTarget, pLanguage, pUseModalDialogs)
 
-        ' An empty port name makes the first CheckCurrent call CheckLog before it checks limits.
-        AppGlobals.PortName = ""
+        ' An empty device model makes the first CheckCurrent call CheckLog before it checks limits.
+        AppGlobals.DeviceModel = ""
 
     End Sub
 
@@ -55,11 +55,11 @@ Public Class Root
         Dim lCatchBordersMinCurrent As Single ' Buffervariable
         Dim lMsg As String
 
-        ' An unknown port gets one CheckLog(True) attempt. If the port name is still empty
+        ' An unknown model gets one CheckLog(True) attempt. If the device model is still empty
         ' afterwards, the method shows a message and returns False.
-        If AppGlobals.PortName = "" Then MeasurementRunner.CheckLog(True)
+        If AppGlobals.DeviceModel = "" Then MeasurementRunner.CheckLog(True)
 
-        If AppGlobals.PortName <> "" Then
+        If AppGlobals.DeviceModel <> "" Then
             ' This fills both borders. If it fails, the method returns False without showing a
             ' message.
             If Not RuntimeSettings.TryGetCurrentBorders(lCatchBordersMaxCurrent, lCatchBordersMinCurrent) Then Return False
@@ -258,10 +258,10 @@ Public Class Root
                 lResult = RuntimeSettings.ApiRoot.GetInternalValue(pNr, pValue, pParam1)
 
             Case 2
-                ' pParam2 decides whether CheckLog runs. The port name is returned either way.
+                ' pParam2 decides whether CheckLog runs. The device model is returned either way.
                 lHasTemp = CBool(pParam2)
                 If lHasTemp Then lResult = MeasurementRunner.CheckLog(CBool(pParam1))
-                pValue = AppGlobals.PortName
+                pValue = AppGlobals.DeviceModel
 
             Case 3
                 ' pValue carries the state in and the updated state out as an Integer.

@@ -168,9 +168,10 @@ Partial Module MeasurementRunner
         If useDefault = True Then
             command = ResourceStrings.ReadResourceString(1527)
         Else
-            ' The same PortName prefix check gives the 29 to 3000 resistance range in SetResistanceLimits.
+            ' The same model prefix check gives the 29 to 3000 resistance range in
+            ' SetResistanceLimits.
             ' currentSetting is a Long, so no fraction reaches the command.
-            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 10, RuntimeSettings.ApiRoot.sngMaxCurr))
+            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * 10, RuntimeSettings.ApiRoot.sngMaxCurr))
             command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
@@ -202,7 +203,7 @@ Partial Module MeasurementRunner
         Else
             ' The factor is 1.7 over the low setting. With sngMaxCurr 2 the value is 3.4, or 34 on
             ' the times-ten branch, and the Long cannot keep the .4.
-            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor * 10, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor))
+            currentSetting = CLng(IIf(String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(1306), True) = 0, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor * 10, RuntimeSettings.ApiRoot.sngMaxCurr * ProtocolConstants.ScaleFactor))
             command = ResourceStrings.ReadResourceString(1546) & Format(currentSetting, ResourceStrings.ReadResourceString(1555)) & ResourceStrings.ReadResourceString(1461)
         End If
         SendCommand(command)
@@ -415,14 +416,14 @@ Partial Module MeasurementRunner
                 result = 9999S
             End If
         Else
-            ' scale starts at 0 and stays 0 when the port prefix matches neither branch, which
+            ' scale starts at 0 and stays 0 when the model prefix matches neither branch, which
             ' makes the result 0.
-            If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
+            If String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
                 ' If slices (3, 2) and (6, 4) read together as 123456, scale is 12.3456. The next
                 ' branch uses slices (3, 1) and (5, 5) over 100000, so the same digits would give
                 ' 1.23456.
                 scale = CSng(Mid(response, 3, 2) & Mid(response, 6, 4)) / 10000S
-            ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Or String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
+            ElseIf String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Or String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
                 scale = CSng(Mid(response, 3, 1) & Mid(response, 5, 5)) / 100000F
             End If
             ' Worked example: field 2048, ZeroOffset 0, sngGainU 1 and scale 3 give 2048 * 3 /
@@ -789,9 +790,9 @@ Partial Module MeasurementRunner
 #End Region
 
     ''' <summary>
-    ''' Checks the header in slice (1, 11) and takes the port name from slice (12, 3). The info is
-    ''' accepted only when the port prefix is one of three known values, and resistance limits are
-    ''' set only then.
+    ''' Checks the header in slice (1, 11) and takes the device model from slice (12, 3). The info
+    ''' is accepted only when the model prefix is one of three known values, and resistance limits
+    ''' are set only then.
     ''' </summary>
     Private Function CheckSerialInfo(ByVal serialInfo As String, Optional ByVal quiet As Boolean = False) As Boolean
         Dim infoValid As Boolean = True
@@ -800,16 +801,16 @@ Partial Module MeasurementRunner
             ReportSequenceError(ResourceStrings.ReadResourceString(6355))
             infoValid = False
         Else
-            Dim previousPort As String
-            previousPort = AppGlobals.PortName
-            AppGlobals.SetPortName(Mid(serialInfo, 12, 3))
+            Dim previousModel As String
+            previousModel = AppGlobals.DeviceModel
+            AppGlobals.SetDeviceModel(Mid(serialInfo, 12, 3))
             ' All three comparisons are evaluated (And, not AndAlso). The branch runs only when
             ' the prefix matches none of them.
-            If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) <> 0 And _
-                        String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) <> 0 And _
-                        String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) <> 0 Then
+            If String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3823), True) <> 0 And _
+                        String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3818), True) <> 0 And _
+                        String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(1306), True) <> 0 Then
                 'Serial info corrupt
-                AppGlobals.SetPortName(previousPort)
+                AppGlobals.SetDeviceModel(previousModel)
                 ReportSequenceError(ResourceStrings.ReadResourceString(6386))
                 infoValid = False
             Else
@@ -825,15 +826,15 @@ Partial Module MeasurementRunner
     ''' resource 1306 gets 29 to 3000 with nominal 30.
     ''' </summary>
     Private Sub SetResistanceLimits()
-        If String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
+        If String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3823), True) = 0 Then
             resistanceMin = 2.9F
             resistanceMax = 30S
             resistanceNominal = 3S
-        ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Then
+        ElseIf String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(3818), True) = 0 Then
             resistanceMin = 2.9F
             resistanceMax = 30S
             resistanceNominal = 3S
-        ElseIf String.Compare(Left(AppGlobals.PortName, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
+        ElseIf String.Compare(Left(AppGlobals.DeviceModel, 2), ResourceStrings.ReadResourceString(1306), True) = 0 Then
             resistanceMin = 29S
             resistanceMax = 3000S
             resistanceNominal = 30S

@@ -101,13 +101,13 @@ Friend Module RuntimeSettings
 
         Dim Applied As Boolean
 
-        ' An empty port name returns False without a message, and MaxCurrent and MinCurrent are
+        ' An empty device model returns False without a message, and MaxCurrent and MinCurrent are
         ' left unchanged.
-        If AppGlobals.PortName <> "" Then
+        If AppGlobals.DeviceModel <> "" Then
 
-            ' The first character of the port name selects the borders. Any other character shows a
-            ' message and returns False, and MaxCurrent and MinCurrent are left unchanged.
-            Select Case AppGlobals.PortName.Chars(0)
+            ' The first character of the device model selects the borders. Any other character shows
+            ' a message and returns False, and MaxCurrent and MinCurrent are left unchanged.
+            Select Case AppGlobals.DeviceModel.Chars(0)
                 Case "1"c
                     MinCurrent = 1.0F
                     MaxCurrent = 1000
@@ -121,7 +121,7 @@ Friend Module RuntimeSettings
                     MaxCurrent = 100
                     Applied = True
                 Case Else
-                    SystemHelpers.ShowMessage(GetText(ResourceStrings.ReadResourceString(736)) & ResourceStrings.ReadResourceString(365) & AppGlobals.PortName, "", MsgBoxStyle.OkOnly)
+                    SystemHelpers.ShowMessage(GetText(ResourceStrings.ReadResourceString(736)) & ResourceStrings.ReadResourceString(365) & AppGlobals.DeviceModel, "", MsgBoxStyle.OkOnly)
             End Select
 
         End If

@@ -6,7 +6,7 @@ Namespace DPG10Lib
 Public Class Root
 
 #Region "Vars"
-    Private run As Boolean
+    Private initialized As Boolean
 #End Region
 
 #Region "Init"
@@ -38,13 +38,13 @@ Public Class Root
     Public Sub Init()
         ' Init runs only once per instance. Later calls return at once, even if the first run left
         ' CheckResources false.
-        If run Then Exit Sub
+        If initialized Then Exit Sub
 
         RuntimeSettings.FillCollection(RuntimeSettings.PendingItems, True)
 
         If RuntimeSettings.CheckResources() Then MeasurementRunner.CheckLog(True)
 
-        run = True
+        initialized = True
     End Sub
 #End Region
 

@@ -3,7 +3,7 @@ Option Compare Text
 Namespace DPG10Lib
     Public Class frmInputSingle
 
-        Private mO As Boolean
+        Private mOkClicked As Boolean
         Private mInput As Single
         Private mLowerLimit As Single, mUpperLimit As Single
         Private mFlag As Boolean
@@ -20,17 +20,17 @@ Namespace DPG10Lib
 
             ShowDialog()
 
-            ' mO is set only by the OK click; closing the window any other way returns False and
-            ' leaves pResultPar unchanged.
-            If mO Then
+            ' mOkClicked is set only by the OK click; closing the window any other way returns False
+            ' and leaves pResultPar unchanged.
+            If mOkClicked Then
                 pResultPar = mInput
             End If
-            Return mO
+            Return mOkClicked
         End Function
 
         Private Sub btnOk_Click(ByVal sender As System.Object, _
                                 ByVal e As System.EventArgs) Handles btnOk.Click
-            mO = True
+            mOkClicked = True
             Close()
         End Sub
 

@@ -361,11 +361,11 @@ Partial Module MeasurementRunner
         confirmTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3047))
         inputTitle = RuntimeSettings.GetText(ResourceStrings.ReadResourceString(3096))
 
-        ' In this mode the current line is saved here and written back after the reply. Otherwise
-        ' only the delay is raised for the receive.
+        ' In this mode the port's NewLine is saved here, set to the frame's end marker and restored
+        ' after the reply. Otherwise only the delay is raised for the receive.
         If SystemHelpers.IsModeOn() Then
-            savedLine = SerialLink.ReadLine()
-            SerialLink.WriteText(ResourceStrings.ReadResourceString(3175))
+            savedLine = SerialLink.GetNewLine()
+            SerialLink.SetNewLine(ResourceStrings.ReadResourceString(3175))
         Else
             RuntimeSettings.DefaultDelay = RuntimeSettings.MediumDelay
         End If
@@ -379,7 +379,7 @@ Partial Module MeasurementRunner
         RuntimeSettings.DefaultDelay = RuntimeSettings.ShortDelay
 
         If SystemHelpers.IsModeOn() Then
-            SerialLink.WriteText(savedLine)
+            SerialLink.SetNewLine(savedLine)
         End If
 
         ' The reply is accepted only with all three fixed markers in place. The measured field
@@ -901,7 +901,7 @@ Partial Module MeasurementRunner
 
     Private Sub ReceiveQuiet(ByRef buffer As String, ByVal target As String, Optional ByVal silent As Boolean = False)
         If SystemHelpers.IsModeOn() Then
-            SerialLink.ReceiveBinaryFile(buffer, target, silent)
+            SerialLink.ReceiveReplyBytewise(buffer, target, silent)
         Else
             TransferHelper.ReceiveQuiet(buffer, target, silent)
         End If
@@ -909,7 +909,7 @@ Partial Module MeasurementRunner
 
     Private Sub ReceiveSimple(ByRef buffer As String, ByVal target As String, Optional ByVal silent As Boolean = False)
         If SystemHelpers.IsModeOn() Then
-            SerialLink.ReceiveFile(buffer, target, silent)
+            SerialLink.ReceiveReply(buffer, target, silent)
         Else
             TransferHelper.ReceiveSimple(buffer, target, silent)
         End If
@@ -917,7 +917,7 @@ Partial Module MeasurementRunner
 
     Private Function ReceiveTimedLoop(ByRef buffer As String, ByVal target As String, Optional ByVal progress As Object = Nothing) As Integer
         If SystemHelpers.IsModeOn() Then
-            Return SerialLink.ReceiveFileWithProgress(buffer, target, progress)
+            Return SerialLink.ReceiveReplyWithProgress(buffer, target, progress)
         Else
             Return TransferHelper.ReceiveTimedLoop(buffer, target, progress)
         End If

@@ -15,7 +15,7 @@ Friend Module MessageLog
     ''' Collection containing all logged messages.
     ''' </summary>
     ''' <remarks></remarks>
-    Private PipeCollection As Collection = New Collection
+    Private LoggedMessages As Collection = New Collection
 
     ''' <summary>
     ''' The parts are not zero-padded, so 9:05:03.007 gives the numbers 9, 5, 3 and 7, and stamps
@@ -29,13 +29,13 @@ Friend Module MessageLog
 
     Friend Sub AddError(ByVal Message As String)
 
-        PipeCollection.Add(ResourceStrings.ReadResourceString(371) & GetTimeStamp() & ResourceStrings.ReadResourceString(384) & Message)
+        LoggedMessages.Add(ResourceStrings.ReadResourceString(371) & GetTimeStamp() & ResourceStrings.ReadResourceString(384) & Message)
 
     End Sub
 
     Friend Sub AddWarning(ByVal Message As String)
 
-        PipeCollection.Add(ResourceStrings.ReadResourceString(387) & GetTimeStamp() & ResourceStrings.ReadResourceString(384) & Message)
+        LoggedMessages.Add(ResourceStrings.ReadResourceString(387) & GetTimeStamp() & ResourceStrings.ReadResourceString(384) & Message)
 
     End Sub
 
@@ -54,7 +54,7 @@ Friend Module MessageLog
 
         Dim LStr As String
 
-        For Each LStr In PipeCollection
+        For Each LStr In LoggedMessages
             ' The text before the first '>' is written as the line header, followed by the message.
             Parts = LStr.Split(New Char() {">"c}, 2)
             Prefix = Parts(0)
@@ -91,18 +91,18 @@ Friend Module MessageLog
     Friend Sub LoadMessages(ByVal DataFileName As String)
         ' Existing messages are discarded before the file is checked. A line with an unknown
         ' prefix stops loading, and the lines read so far are kept.
-        PipeCollection.Clear()
+        LoggedMessages.Clear()
 
         Dim TempChr As Char
         Dim Position As Integer
 
-        Dim AnotherStreamReader As StreamReader = New StreamReader(DataFileName)
+        Dim Reader As StreamReader = New StreamReader(DataFileName)
 
         Try
-            While Not AnotherStreamReader.EndOfStream
+            While Not Reader.EndOfStream
 
                 Dim TotalCommand As String
-                Dim Str As String = AnotherStreamReader.ReadLine
+                Dim Str As String = Reader.ReadLine
 
                 If Str.StartsWith(ResourceStrings.ReadResourceString(371)) Then
                     TotalCommand = ResourceStrings.ReadResourceString(468)
@@ -110,7 +110,7 @@ Friend Module MessageLog
                     TotalCommand = ResourceStrings.ReadResourceString(471)
                 Else
                     MsgBox(ResourceStrings.ReadResourceString(474) & Str & ResourceStrings.ReadResourceString(465), MsgBoxStyle.OkOnly)
-                    AnotherStreamReader.Close()
+                    Reader.Close()
                     Return
                 End If
 
@@ -140,11 +140,11 @@ Friend Module MessageLog
 
                 End While
 
-                PipeCollection.Add(TotalCommand)
+                LoggedMessages.Add(TotalCommand)
 
             End While
         Finally
-            AnotherStreamReader.Close()
+            Reader.Close()
         End Try
         LineIndex = 1
 
@@ -152,7 +152,7 @@ Friend Module MessageLog
 
     Friend Function ReadNextMessage() As String
         ' The index must lie between 1 and the item count. Otherwise Collection raises an error.
-        Dim Temp As String = CStr(PipeCollection.Item(LineIndex))
+        Dim Temp As String = CStr(LoggedMessages.Item(LineIndex))
         LineIndex += 1
         Return Temp
     End Function

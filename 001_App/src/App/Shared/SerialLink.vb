@@ -27,12 +27,12 @@ Friend Sub ConfigurePort()
   GetPort().NewLine = ResourceStrings.ReadResourceString(8146)
 End Sub
 
-Friend Sub WriteText(NewNum As String)
-  GetPort().NewLine = NewNum
+Friend Sub SetNewLine(NewLine As String)
+  GetPort().NewLine = NewLine
 End Sub
 
-Friend Function ReadLine() As String
-    ReadLine = GetPort().NewLine
+Friend Function GetNewLine() As String
+    GetNewLine = GetPort().NewLine
 End Function
 
 Friend Sub SetTimeout(intRseponTime As Integer)
@@ -59,7 +59,7 @@ End Sub
 ''' The incoming length of strRecive is the number of bytes to read, so an 8-character string reads
 ''' 8 bytes; its content is then replaced.
 ''' </summary>
-Friend Sub ReceiveFile(ByRef strRecive As String, strSendCommand As String, Optional ReplyIfFail As Boolean = False)
+Friend Sub ReceiveReply(ByRef strRecive As String, strSendCommand As String, Optional ReplyIfFail As Boolean = False)
     Dim intStrSendLenth As Integer, i As Integer, PortName As String
     Dim iByteReadToNum() As Byte
     Dim strErrMsg As String = Nothing
@@ -113,7 +113,7 @@ End Sub
 ''' <summary>
 ''' Waits up to MaxAttempts polls of 10, so the default 30 gives a wait of up to 300.
 ''' </summary>
-Friend Function ReceiveFileWithProgress(ByRef strRecive As String, strSendCommand As String, Optional CmdIfFail As Object = Nothing) As Integer
+Friend Function ReceiveReplyWithProgress(ByRef strRecive As String, strSendCommand As String, Optional CmdIfFail As Object = Nothing) As Integer
     Dim PortName As String, intStrSendLenth As Integer, i As Integer
     Dim strErrMsg As String = Nothing
     Dim blnResult As Boolean
@@ -169,7 +169,7 @@ Friend Function ReceiveFileWithProgress(ByRef strRecive As String, strSendComman
 
 End Function
 
-Friend Sub ReceiveBinaryFile(ByRef strRecive As String, strSendCommand As String,
+Friend Sub ReceiveReplyBytewise(ByRef strRecive As String, strSendCommand As String,
                            Optional ReplyIfFail As Boolean = False)
 
     Dim intStrSendLenth As Integer, i As Integer, PortName As String

@@ -75,7 +75,7 @@ Public Class Root
         ' and max 1000, 1200 fails. A preset max above 1500 rejects every current.
         If CheckCurrent Then
             ' Grenzen abpruefen
-            CheckCurrent = lCatchBordersMinCurrent <= pMaxCurrent And pMaxCurrent <= lCatchBordersMaxCurrent And lCatchBordersMaxCurrent <= 1500
+            CheckCurrent = lCatchBordersMinCurrent <= pMaxCurrent And pMaxCurrent <= lCatchBordersMaxCurrent And lCatchBordersMaxCurrent <= ProtocolConstants.DefaultLimit
         End If
 
         ' The message always shows the preset borders, including when the failure came from the
